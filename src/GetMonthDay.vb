@@ -64,7 +64,7 @@ Public Class GetMonthDay
             daymonths = sopdate.GetDaysInMonth(GetDate.Value.Year, GetDate.Value.Month)
 
             day = sopdate.GetYear(nowdate) & "年" & sopdate.GetMonth(nowdate) & "月" & sopdate.GetDayOfMonth(nowdate) & "日"
-            If sopdate.IsLeapDay(nowdate.Year, nowdate.Month, daymonths, 0) = False Then
+            If sopdate.GetLeapMonth(sopdate.GetYear(nowdate)) > 0 AndAlso sopdate.GetMonth(nowdate) >= sopdate.GetLeapMonth(sopdate.GetYear(nowdate)) Then
                 day = sopdate.GetYear(nowdate) & "年" & (sopdate.GetMonth(nowdate) - 1) & "月" & sopdate.GetDayOfMonth(nowdate) & "日"
 
             End If
