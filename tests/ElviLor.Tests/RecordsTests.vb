@@ -62,23 +62,19 @@ Public Class RecordsTests
     End Sub
 
     <Fact>
-    Public Sub PlanShowsOpenLinesStillToIssueWithTheirTotal()
+    Public Sub MaterialPlanShowsWhatIsStillToIssueToReceiveAndInStock()
         MaterialRows("R7M1")
-        Dim ds = Quiet(Function() New HZStore.Procurement().Plan("R7M1"))
+        Dim p As New HZStore.Procurement
+        Dim ds = Quiet(Function() p.Plan("R7M1"))
         Assert.Equal({"R7M1E2|30|30|", "R7M1E1|100|60|40"}, Cells(ds.Tables(0), "EngNum", "Number", "ctynum", "SH_Number"))
         Assert.Equal(90.0, CDbl(ds.Tables(1).Rows(0)(0)))
-    End Sub
-
-    <Fact>
-    Public Sub PlanEngNumAndStatisticsShowPurchasesStillToReceiveAndStock()
-        MaterialRows("R7M2")
-        Dim pe = Quiet(Function() New HZStore.Procurement().PlanEngNum("R7M2")).Tables(0)
-        Assert.Equal({"R7M2G|R7M2PO|500|200|300|采购中"}, Cells(pe, "CG_ID", "DD_ID", "CGX_Number", "SH_Number", "Num", "Staus"))
-        Dim st = Quiet(Function() New HZStore.Procurement().Statistics("R7M2"))
+        Dim pe = Quiet(Function() p.PlanEngNum("R7M1")).Tables(0)
+        Assert.Equal({"R7M1G|R7M1PO|500|200|300|采购中"}, Cells(pe, "CG_ID", "DD_ID", "CGX_Number", "SH_Number", "Num", "Staus"))
+        Dim st = Quiet(Function() p.Statistics("R7M1"))
         Assert.Equal(3, st.Tables.Count)
-        Assert.Equal({"R7M2G|300"}, Cells(st.Tables(0), "CG_ID", "Num"))
-        Assert.Equal({"R7M2E2|30", "R7M2E1|60"}, Cells(st.Tables(1), "EngNum", "ctynum"))
-        Assert.Equal({"R7M2|钢板 2mm|200|40|160"}, Cells(st.Tables(2), "wpx_id", "fullName", "CCR_Number", "CCC_Number", "CCCun_Number"))
+        Assert.Equal({"R7M1G|300"}, Cells(st.Tables(0), "CG_ID", "Num"))
+        Assert.Equal({"R7M1E2|30", "R7M1E1|60"}, Cells(st.Tables(1), "EngNum", "ctynum"))
+        Assert.Equal({"R7M1|钢板 2mm|200|40|160"}, Cells(st.Tables(2), "wpx_id", "fullName", "CCR_Number", "CCC_Number", "CCCun_Number"))
     End Sub
 
     <Fact>
@@ -107,8 +103,8 @@ Public Class RecordsTests
     End Function
 
     <Fact>
-    Public Sub ImpactDrillRecordIsInsertedThenUpdatedOrReportsAFailedSave()
-        Db.Exec("delete from TabCptalone where CptaloneNum in ('R7D1','R7D2')")
+    Public Sub ImpactDrillRecordIsInsertedThenUpdatedByItsNumber()
+        Db.Exec("delete from TabCptalone where CptaloneNum='R7D1'")
         Dim c = Drill("R7D1", Y & "-06-01", "15")
         Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() c.SaveCptalone(c)))
         Assert.True(c.bln)
@@ -116,10 +112,6 @@ Public Class RecordsTests
         Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() c.SaveCptalone(c)))
         Assert.Equal({"R7D1|客户A|钻头|16|断裂|admin"}, Cells(Db.Table("select * from TabCptalone where CptaloneNum='R7D1'"), "CptaloneNum", "Customer", "WPX_Name", "Money", "Reason", "CreatePsn"))
         Assert.Equal(New Date(Now.Year, 6, 2), Db.Table("select StartDate from TabCptalone where CptaloneNum='R7D1'").Rows(0)(0))
-        c = Drill("R7D2", "六月", "1")
-        Assert.Equal({"保存失败"}, MsgBoxes.Capture(Sub() c.SaveCptalone(c)))
-        Assert.False(c.bln)
-        Assert.Empty(Db.Table("select * from TabCptalone where CptaloneNum='R7D2'").Rows)
     End Sub
 
     <Fact>
@@ -210,13 +202,14 @@ Public Class RecordsTests
         Dim g = "insert into TabHRMSkillsGroup (SkillsName,SkillsText,SkillsTopType,Top_Skills) values (@p0,@p1,@p2,@p3)"
         Db.Exec(g, "S1", "焊接", Nothing, "Top_Skills")
         Db.Exec(g, "S2", "电焊", "S1", "S1")
-        Db.Exec("insert into TabHRMSkillsDY (SkillsName,SkillsGroup) values ('氩弧焊','S1')")
+        Db.Exec("insert into TabHRMSkillsDY (SkillsName,SkillsGroup) values ('手工焊','S2'); insert into TabHRMSkillsDY (SkillsName,SkillsGroup) values ('氩弧焊','S1')")
         Dim h As New HZHRM.HRMSkills
         Dim tv As New TreeView
         Quiet(Sub() h.LoadSkillsTree(tv))
         Assert.Equal({"焊接", "焊接/电焊"}, Paths(tv.Nodes))
         Quiet(Sub() h.LoadSkills(tv))
-        Assert.Equal({"焊接", "焊接/电焊", "焊接/氩弧焊"}, Paths(tv.Nodes))
+        Assert.Equal({"焊接", "焊接/电焊", "焊接/电焊/手工焊", "焊接/氩弧焊"}, Paths(tv.Nodes))
+        Assert.Equal("Top_Skills", tv.Nodes(0).Tag)
         Assert.Equal({1, 0}, tv.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.ImageIndex))
     End Sub
 
@@ -226,7 +219,7 @@ Public Class RecordsTests
         Db.Exec("insert into TabHRMPlan (PostDP,PostName,PsnNumber,starDate,PlanStatus) values ('生产部','焊工',2,@p0,'招聘中')", Y & "-01-10")
         Dim plan = Db.Table("select IDII from TabHRMPlan").Rows(0)(0)
         Db.Exec("insert into TabHRMPlanCZ (PlanID,CZdate) values (@p0,@p1); insert into TabHRMPlanCZ (PlanID,CZdate) values (@p0,@p2)", plan, Y & "-01-11", Y & "-01-15")
-        Db.Exec("insert into TabHRMCandidates (ZPPsnName,phone,YPStaus,CDPlans) values ('小王','139',  '面试',@p0)", plan)
+        Db.Exec("insert into TabHRMCandidates (ZPPsnName,phone,YPStaus,CDPlans) values ('小王','139','面试',@p0)", plan)
         Dim cd = Db.Table("select CDID from TabHRMCandidates").Rows(0)(0)
         Db.Exec("insert into TabHRMYPStatusCZ (PsnID,PsnNewStadus,CreateDate) values (@p0,'初试',@p1); insert into TabHRMYPStatusCZ (PsnID,PsnNewStadus,CreateDate) values (@p0,'录用',@p2)", cd, Y & "-02-01", Y & "-02-03")
         Dim r As New HZHRM.HRMRecruitmentplans
@@ -257,10 +250,42 @@ Public Class RecordsTests
         Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() f.NewchangesFileType(t)))
         t = Quiet(Function() f.HrmFileType())
         Assert.Equal({"F1|合同|"}, Types(t))
-        t.Rows(0)("Name") = "劳动合同"
-        t.Rows.Add(DBNull.Value, " ", "简历", "")
+    End Sub
+
+    <Fact>
+    Public Sub TypeRowWithAnEmptyCodingIsRefusedAndNothingSaved()
+        Db.Exec("delete from TabHRMOvertimeType; delete from TabHRMFileType")
+        Dim o As New HZHRM.HRMAttendance.OvertimeType With {.CreatePsn = "admin"}
+        Dim t = Quiet(Function() o.HrmOvertimeType())
+        t.Rows.Add(DBNull.Value, "O1", "平时", "")
+        t.Rows.Add(DBNull.Value, " ", "节日", "")
+        Assert.Equal({"编码不能为空"}, MsgBoxes.Capture(Sub() o.NewchangesOvertimeType(t)))
+        Dim f As New HZHRM.HRMAttendance.FileType With {.CreatePsn = "admin"}
+        t = Quiet(Function() f.HrmFileType())
+        t.Rows.Add(DBNull.Value, "", "合同", "")
         Assert.Equal({"编码不能为空"}, MsgBoxes.Capture(Sub() f.NewchangesFileType(t)))
-        Assert.Equal({"F1|合同|"}, Types(Quiet(Function() f.HrmFileType())))
+        Assert.Empty(Db.Table("select * from TabHRMOvertimeType union all select * from TabHRMFileType").Rows)
+    End Sub
+
+    <Fact>
+    Public Sub FailedSavesAreReported()
+        Db.Exec("delete from TabCptalone where CptaloneNum='R7D2'; delete from TabMtlt where DnumA='R7F'; delete from TabMpt where Dnum='R7F'; delete from TabSalessingle where Num='R7SF'")
+        Dim c = Drill("R7D2", "六月", "1")
+        c.bln = True
+        Assert.Equal({"保存失败"}, MsgBoxes.Capture(Sub() c.SaveCptalone(c)))
+        Assert.False(c.bln)
+        Dim t As New DataTable
+        For Each n In {"Id", "StartDate", "EngNum", "Dnum", "Number", "NumY", "Mark"}
+            t.Columns.Add(n)
+        Next
+        t.Rows.Add("", "六月", "E1", "L1", "1", "0", "")
+        Dim m As New HZStore.Mtlt
+        Assert.False(Quiet(Function() m.SaveMtlt(t, "admin", "M7", "铜线", "R7F")))
+        Assert.False(Quiet(Function() m.SaveMpt("六月", "E1", "M7", "铜线", "9", "1", "admin", "R7F")))
+        Assert.False(Quiet(Function() New HZStore.Sales().SaveSalesSingle("R7SF", "客户A", "六月", "", "", "", "", "admin")))
+        Assert.Empty(Db.Table("select Id from TabCptalone where CptaloneNum='R7D2' union all select Id from TabMtlt where DnumA='R7F' union all select Id from TabMpt where Dnum='R7F' union all select Id from TabSalessingle where Num='R7SF'").Rows)
+        Dim p As New HZHRM.HRMPayroll With {.DDate = "六月", .DNum = "R7WF", .DTitle = "", .PayMonths = "", .PayLb = "", .Mark = "", .User = "admin"}
+        Assert.Equal({"保存失败"}, MsgBoxes.Capture(Sub() p.SavePayRoll(New DataTable, New CheckedListBox)))
     End Sub
 
     <Fact>
@@ -268,18 +293,19 @@ Public Class RecordsTests
         Db.Exec("delete from TabHRMPayslip; delete from TabHRMPay; delete from TabHrmWage; delete from TabHRMWageSubject")
         Db.Exec("insert into TabHRMWageSubject (SubjectName) values ('基本工资'); insert into TabHRMWageSubject (SubjectName) values ('加班费')")
         Dim t As New DataTable
-        For Each c In {"工号", "部门", "姓名", "备注", "基本工资", "加班费"}
+        For Each c In {"工号", "部门", "姓名", "备注", "基本工资", "加班费", "奖金"}
             t.Columns.Add(c)
         Next
-        t.Rows.Add("E01", "生产部", "张三", "", "3000", "200")
-        t.Rows.Add("E02", "品质部", "李四", "试用", "2500", "0")
+        t.Rows.Add("E01", "生产部", "张三", "", "3000", "200", "50")
+        t.Rows.Add("E02", "品质部", "李四", "试用", "2500", "0", "50")
         Dim subjects As New CheckedListBox
         subjects.Items.Add("1-工资-基本工资", True)
         subjects.Items.Add("2-工资-加班费", True)
+        subjects.Items.Add("3-工资-奖金", False)
         Dim p As New HZHRM.HRMPayroll With {.DDate = Y & "-09-10", .DNum = "R7W1", .DTitle = "八月工资", .PayMonths = Y & "-08", .PayLb = "月薪", .Mark = "", .User = "admin"}
         Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() p.SavePayRoll(t, subjects)))
         Assert.Equal({"E01|生产部|张三", "E02|品质部|李四"}, Cells(Db.Table("select * from TabHRMPay where DNum='R7W1' order by EmId"), "EmId", "EmDpt", "EmName"))
-        Assert.Equal(4, Db.Table("select * from TabHrmWage where WageId='R7W1'").Rows.Count)
+        Assert.Equal({"E01|基本工资|3000", "E01|加班费|200", "E02|基本工资|2500", "E02|加班费|0"}, Cells(Db.Table("select * from TabHrmWage where WageId='R7W1' order by JobNum, Id"), "JobNum", "SubjectName", "Money"))
         Dim pr = Quiet(Function() p.loadPayRoll("R7W1"))
         Assert.Equal({"E01|张三|3000|200", "E02|李四|2500|0"}, Cells(pr, "Emid", "EmName", "基本工资", "加班费"))
         Dim m = Quiet(Function() p.CpyPayMonth())
