@@ -136,7 +136,7 @@ Partial Public Class HZStore
                 Case "盈利分析"
                     sqlText += "select a.Production,a.EngNum,a.WPX_Name,b.DD_Number,c.B_Price," & vbCrLf
                     sqlText += "b.DD_Number * c.B_Price as B_Money,a.Create_Number,a.G_Price," & vbCrLf
-                    sqlText += "a.G_Money,a.H_Money,a.ALlMoney ,b.DD_Number * c.B_Price-cast(ALlMoney as float(38,2))as ' '" & vbCrLf
+                    sqlText += "a.G_Money,a.H_Money,a.ALlMoney ,b.DD_Number * c.B_Price-cast(ALlMoney as decimal(38,2))as ' '" & vbCrLf
                     sqlText += "from (SELECT Production,EngNum,WPX_Name," & vbCrLf
                     sqlText += "sum(cast([Create_Number] as float)) as Create_Number,avg(cast(G_Price as float))as G_Price," & vbCrLf
                     sqlText += "sum(cast([Create_Number] as float)* cast([G_Price] as float)) as G_Money," & vbCrLf
