@@ -113,4 +113,125 @@ Public Class ProductionTests
         Assert.Contains(": " & Money(-5), Footer(g2))
     End Sub
 
+    <Fact>
+    Public Sub MaterielStatShowsTheMonthsQuotesPerSubject()
+        Reset()
+        Subjects("印刷", "丝印")
+        Order("P6-M1", "杯垫", 1000, "2026-03-05")
+        Order("P6-M2", "杯垫", 10, "2026-04-05")
+        Price("杯垫", "印刷", 0.35D)
+        Price("杯垫", "丝印", 0.1D)
+        Db.Exec("insert into TabEngNumAlgorithm(EngNum,TotalAllNum,price) values('P6-M1',1100,0.35)")
+        Db.Exec("insert into TabEngNumWPX(EngNum,Ingredients,TotalConsumption) values('P6-M1',1,12.5)")
+        Dim g As New UltraGrid
+        Assert.Empty(MsgBoxes.Capture(Sub() Call New HZStore.Warehouse().loadMaterielStatII(g, Picker(New Date(2026, 3, 20)))))
+        Assert.Equal(1, Rows(g).Rows.Count)
+        Dim r As DataRow = Rows(g).Rows(0)
+        Assert.Equal("P6-M1", r("EngNum"))
+        Assert.Equal(0.35D, CDec(r("印刷报价")))
+        Assert.Equal(350D, CDec(r("印刷报价金额")))
+        Assert.Equal(100D, CDec(r("丝印报价金额")))
+        Assert.Equal(450D, CDec(r("总金额")))
+        Assert.Equal(35D, CDec(r("超出金额")))
+        Assert.Equal("1.00%", r(" ").ToString)
+        Assert.Equal(12.5D, CDec(r("TotalConsumption")))
+        Assert.True(Col(g, "EngNum1").Hidden)
+        Assert.Equal("下单日期", Col(g, "StartDate").Header.Caption)
+        Assert.Equal(88, Col(g, "总金额").Width)
+    End Sub
+
+    <Fact>
+    Public Sub DailyAgendaListsArrangedDaysInRange()
+        Reset()
+        Db.Exec("insert into TabTaskAgt(Documentary,EngNum,WPX_Name,GroupB,G_X,TaskMonth) values('张三','P6-T1','杯垫','A组','印刷','202603')")
+        Dim days As New Dictionary(Of String, Integer) From {{"05", 30}, {"03", 20}, {"04", 0}, {"20", 40}}
+        For Each kv In days
+            Db.Exec("insert into TabTaskArrangement(EngNum,GroupB,PdtDate,CreateNumber,TaskMonth) values('P6-T1','A组',@p0,@p1,'202603')", kv.Key, kv.Value)
+        Next
+        Dim g As New UltraGrid
+        Assert.Empty(MsgBoxes.Capture(Sub() Call New HZStore.DailyAgt().LoadDailyAgt(g, "20260301", "20260310")))
+        Dim t As DataTable = Rows(g)
+        Assert.Equal(2, t.Rows.Count)
+        Assert.Equal("20260303", t.Rows(0)("PdtDate"))
+        Assert.Equal(20, CInt(t.Rows(0)("CreateNumber")))
+        Assert.Equal("20260305", t.Rows(1)("PdtDate"))
+        Assert.Equal("张三", t.Rows(1)("Documentary"))
+        Assert.Equal("安排生产数量", Col(g, "CreateNumber").Header.Caption)
+        Assert.Equal("实际生产数量", Col(g, "ActualNum").Header.Caption)
+        Assert.Equal(118, Col(g, "WPX_Name").Width)
+    End Sub
+
+    Private Shared Sub QuoteData()
+        Reset()
+        Subjects("印刷", "丝印")
+        Order("P6-Q1", "杯垫", 1000, "2026-03-05")
+        Price("杯垫", "印刷", 0.35D)
+        Db.Exec("insert into TabDptQuote(EngNum,WPX_Name,Dpt,DD_Number,B_Price) values('P6-Q1','杯垫','印刷',1000,0.3)")
+    End Sub
+
+    Private Shared Function Quotes() As DataTable
+        Return Db.Table("select EngNum,WPX_Name,Dpt,DD_Number,B_Price,Mark,CreatePsn from TabDptQuote order by Dpt")
+    End Function
+
+    Private Shared Function Prices() As DataTable
+        Return Db.Table("select WPX_Name,Dpt,B_Price,B_Money,Mark,CreatePsn from TabItemsPrice order by Dpt")
+    End Function
+
+    <Fact>
+    Public Sub DepartmentQuotesShowAndSaveFromTheTable()
+        QuoteData()
+        Dim f As New HZStore.Finance
+        Dim t As DataTable = f.DptQuote("P6-Q1")
+        Assert.Equal(2, t.Rows.Count)
+        Dim r As DataRow = t.Select("DP_Name='印刷'")(0)
+        Assert.Equal(0.35D, CDec(r("B_Price")))
+        Assert.Equal(350D, CDec(r("B_Money")))
+        Assert.True(IsDBNull(t.Select("DP_Name='丝印'")(0)("B_Price")))
+        Assert.Empty(MsgBoxes.Capture(Sub() f.SaveQuote(t, "P6-Q1", "admin")))
+        Assert.Equal(1, Quotes().Rows.Count)
+        r("B_Price") = 0.4D : r("B_Money") = 400D : r("Mark") = "改价"
+        Dim s As DataRow = t.Select("DP_Name='丝印'")(0)
+        s("B_Price") = 0.1D : s("B_Money") = 100D
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() f.SaveQuote(t, "P6-Q1", "admin")))
+        Assert.Null(t.GetChanges)
+        Dim q As DataTable = Quotes()
+        Assert.Equal(2, q.Rows.Count)
+        Assert.Equal(0.4D, CDec(q.Rows(1)("B_Price")))
+        Assert.Equal("改价", q.Rows(1)("Mark"))
+        Assert.True(IsDBNull(q.Rows(1)("CreatePsn")))
+        Assert.Equal(0.1D, CDec(q.Rows(0)("B_Price")))
+        Assert.Equal(1000D, CDec(q.Rows(0)("DD_Number")))
+        Assert.Equal("admin", q.Rows(0)("CreatePsn"))
+        Dim p As DataTable = Prices()
+        Assert.Equal(2, p.Rows.Count)
+        Assert.Equal(400D, CDec(p.Rows(1)("B_Money")))
+        Assert.Equal("admin", p.Rows(1)("CreatePsn"))
+        Assert.Equal(0.1D, CDec(p.Rows(0)("B_Price")))
+        Assert.Equal(0.4D, CDec(f.DptQuote("P6-Q1").Select("DP_Name='印刷'")(0)("B_Price")))
+    End Sub
+
+    <Fact>
+    Public Sub DepartmentQuotesSaveFromTheGrid()
+        QuoteData()
+        Dim f As New HZStore.Finance
+        Dim g As New UltraGrid
+        g.DataSource = f.DptQuoteII("P6-Q1")
+        Assert.Empty(MsgBoxes.Capture(Sub() f.SaveQuote(g, "P6-Q1", "admin")))
+        Dim t As DataTable = Rows(g)
+        Dim s As DataRow = t.Select("DP_Name='丝印'")(0)
+        Assert.Equal(1000D, CDec(s("DD_Number")))
+        s("B_Price") = 0.2D : s("B_Money") = 200D
+        t.Select("DP_Name='印刷'")(0)("B_Price") = 0.5D
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() f.SaveQuote(g, "P6-Q1", "lisi")))
+        Assert.Null(t.GetChanges)
+        Dim q As DataTable = Quotes()
+        Assert.Equal(2, q.Rows.Count)
+        Assert.Equal(0.2D, CDec(q.Rows(0)("B_Price")))
+        Assert.Equal("lisi", q.Rows(0)("CreatePsn"))
+        Assert.Equal(0.5D, CDec(q.Rows(1)("B_Price")))
+        Dim p As DataTable = Prices()
+        Assert.Equal(200D, CDec(p.Rows(0)("B_Money")))
+        Assert.Equal(0.5D, CDec(p.Rows(1)("B_Price")))
+    End Sub
+
 End Class
