@@ -348,6 +348,10 @@ Public Class TsqlFunction
                 Case "datediff" : Return TVal.DateDiff(a(1), a(2), a(3))
                 Case "dateadd" : Return TVal.DateAdd(a(1), a(2), a(3))
                 Case "newid" : Return Guid.NewGuid().ToString().ToUpperInvariant()
+                Case "numeq"   ' a number and a text that reads as the same number
+                    Dim y As Object = Nothing
+                    If (TypeOf a(1) Is String) = (TypeOf a(2) Is String) OrElse Not TVal.TryNum(a(1), x) OrElse Not TVal.TryNum(a(2), y) Then Return 0L
+                    Return If(CDbl(x) = CDbl(y), 1L, 0L)
                 Case "rowcount"   ' once per row, from the INSTEAD OF triggers of partitioned views
                     TVal.RowCounter += 1
                     Return 0L

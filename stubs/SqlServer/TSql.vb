@@ -588,6 +588,7 @@ Public Class TSql
                 Return "(" & TParen(x.Items) & ")"
             Case Tok.CASEG
                 i += 1
+                If x.Items.Count > 0 AndAlso Not x.Items(0).Isw("WHEN") Then Return SimpleCase(x.Items)
                 Return "CASE " & TExpr(x.Items, 0, x.Items.Count) & " END"
             Case Tok.WORD, Tok.QID
                 If x.Kind = Tok.WORD AndAlso i + 1 < b AndAlso t(i + 1).Kind = Tok.PAREN Then
@@ -600,6 +601,27 @@ Public Class TSql
         End Select
         i += 1
         Return TokSql(x)
+    End Function
+
+    ' CASE base WHEN v THEN ...: SQL Server compares a number with a text as numbers (0.0 matches '0'),
+    ' so each WHEN becomes "base = v", or else equal as numbers.
+    Private Function SimpleCase(ByVal items As List(Of Tok)) As String
+        Dim cut As New List(Of Integer)
+        For k As Integer = 0 To items.Count - 1
+            If items(k).Isw("WHEN") OrElse items(k).Isw("THEN") OrElse items(k).Isw("ELSE") Then cut.Add(k)
+        Next
+        cut.Add(items.Count)
+        Dim base As String = "(" & TExpr(items, 0, cut(0)) & ")"
+        Dim o As String = "CASE"
+        For k As Integer = 0 To cut.Count - 2
+            Dim part As String = TExpr(items, cut(k) + 1, cut(k + 1))
+            If items(cut(k)).Isw("WHEN") Then
+                o &= " WHEN " & base & " = (" & part & ") OR tsql('numeq', " & base & ", " & part & ") = 1"
+            Else
+                o &= " " & items(cut(k)).Text.ToUpperInvariant() & " " & part
+            End If
+        Next
+        Return o & " END"
     End Function
 
     Private Function TParen(ByVal items As List(Of Tok)) As String

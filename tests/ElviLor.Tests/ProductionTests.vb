@@ -96,6 +96,9 @@ Public Class ProductionTests
         Order("P6-E2", "鼠标垫", 50, "2026-03-01")
         Price("杯垫", "印刷", 1D)
         Price("鼠标垫", "丝印", 1.5D)
+        Record("印刷", "2026-03-02", "P6-E3", "杯托", "10", "1", "10", "0")
+        Order("P6-E3", "杯托", 10, "2026-03-01")
+        Price("杯托", "印刷", 0D)
         Dim w As New HZStore.Warehouse
         Dim g As New UltraGrid
         Assert.Empty(MsgBoxes.Capture(Sub() w.SumStatistics("盈利分析", g, "")))
@@ -103,14 +106,15 @@ Public Class ProductionTests
         Assert.Equal(100.0, CDbl(r("B_Money")))
         Assert.Equal(40.0, CDbl(r(" ")))
         Assert.Equal("报价金额", Col(g, "B_Money").Header.Caption)
-        Assert.Contains("总金额: " & Money(180), Footer(g))
+        Assert.Contains("总金额: " & Money(190), Footer(g))
         Dim g2 As New UltraGrid
         Assert.Empty(MsgBoxes.Capture(Sub() w.SumStatistics("盈利分析二", g2, "")))
         r = Rows(g2).Select("EngNum='P6-E2'")(0)
         Assert.Equal(75.0, CDbl(r("B_Money")))
         Assert.Equal(-45.0, CDbl(r(" ")))
         Assert.Equal("-60.00%", r("  ").ToString)
-        Assert.Contains(": " & Money(-5), Footer(g2))
+        Assert.Equal("-1000.00%", Rows(g2).Select("EngNum='P6-E3'")(0)("  ").ToString)
+        Assert.Contains(": " & Money(-15), Footer(g2))
     End Sub
 
     <Fact>
@@ -232,6 +236,148 @@ Public Class ProductionTests
         Dim p As DataTable = Prices()
         Assert.Equal(200D, CDec(p.Rows(0)("B_Money")))
         Assert.Equal(0.5D, CDec(p.Rows(1)("B_Price")))
+    End Sub
+
+    <Fact>
+    Public Sub WorkerQuotesShowAndSave()
+        QuoteData()
+        Db.Exec("insert into TabProductiondp(DP_Name) values('印刷')")
+        Db.Exec("insert into TabProductiondp(DP_Name) values('丝印')")
+        Db.Exec("insert into TabDptQuoteWorkers(EngNum,WPX_Name,Dpt,B_Price) values('P6-Q1','杯垫','印刷',0.2)")
+        Dim f As New HZStore.Finance
+        Dim t As DataTable = f.DptQuoteG("P6-Q1")
+        Assert.Equal(2, t.Rows.Count)
+        Dim r As DataRow = t.Select("DP_Name='印刷'")(0)
+        Assert.Equal(0.2D, CDec(r("B_Price")))
+        Assert.Equal("杯垫", t.Select("DP_Name='丝印'")(0)("WPX_Name"))
+        Assert.Empty(MsgBoxes.Capture(Sub() f.SaveQuoteG(t, "P6-Q1", "admin")))
+        r("B_Price") = 0.25D : r("Mark") = "计件"
+        t.Select("DP_Name='丝印'")(0)("B_Price") = 0.05D
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() f.SaveQuoteG(t, "P6-Q1", "admin")))
+        Assert.Null(t.GetChanges)
+        Dim q As DataTable = Db.Table("select Dpt,WPX_Name,B_Price,Mark,CreatePsn from TabDptQuoteWorkers order by Dpt")
+        Assert.Equal(2, q.Rows.Count)
+        Assert.Equal(0.05D, CDec(q.Rows(0)("B_Price")))
+        Assert.Equal("admin", q.Rows(0)("CreatePsn"))
+        Assert.Equal(0.25D, CDec(q.Rows(1)("B_Price")))
+        Assert.Equal("计件", q.Rows(1)("Mark"))
+        Assert.True(IsDBNull(q.Rows(1)("CreatePsn")))
+    End Sub
+
+    <Fact>
+    Public Sub PriceDetailsListOrdersByDate()
+        QuoteData()
+        Price("杯垫", "丝印", 0.1D)
+        Order("P6-Q0", "鼠标垫", 50, "2026-03-01")
+        Dim t As DataTable = New HZStore.Finance().PriceDetails("where a.EngNum like 'P6-Q%'")
+        Assert.Equal(3, t.Rows.Count)
+        Assert.Equal("2026-03-01", t.Rows(0)("StartDate"))
+        Assert.True(IsDBNull(t.Rows(0)("B_Money")))
+        Dim r As DataRow = t.Select("Dpt='印刷'")(0)
+        Assert.Equal("2026-03-05", r("StartDate"))
+        Assert.Equal(350D, CDec(r("B_Money")))
+        Assert.Equal(100D, CDec(t.Select("Dpt='丝印'")(0)("B_Money")))
+    End Sub
+
+    <Fact>
+    Public Sub PreparationDetailsShowIssuesPerDateAndTheResidual()
+        Reset()
+        Db.Exec("insert into TabMpt(StartDate,EngNum,WPX_ID,WPX_Name,Number,NumY,Dnum) values('2026-03-02','P6-L1','W1','布料',100,'5','BL01')")
+        Db.Exec("insert into TabMpt(StartDate,EngNum,WPX_ID,WPX_Name,Number,NumY,Dnum) values('2026-03-04','P6-L1','W2','胶水',50,'1','BL02')")
+        Db.Exec("insert into TabMtlt(StartDate,WPX_ID,DnumA,Number) values('2026-03-03','W1','BL01',30)")
+        Db.Exec("insert into TabMtlt(StartDate,WPX_ID,DnumA,Number) values('2026-03-05','W1','BL01',20)")
+        Dim g As New UltraGrid
+        Assert.Empty(MsgBoxes.Capture(Sub() Call New HZStore.Yield().loadDetails(g, Picker(New Date(2026, 3, 1)), Picker(New Date(2026, 3, 31)), "where a.EngNum='P6-L1'")))
+        Dim t As DataTable = Rows(g)
+        Assert.Equal(2, t.Rows.Count)
+        Dim r As DataRow = t.Select("Dnum='BL01'")(0)
+        Assert.Equal(30.0, CDbl(r("2026-03-03-L")))
+        Assert.Equal(20.0, CDbl(r("2026-03-05-L")))
+        Assert.Equal(50.0, CDbl(r("Residual")))
+        Assert.Equal("剩余备料", Col(g, "Residual").Header.Caption)
+        Assert.Equal("备料日期", Col(g, "StartDate").Header.Caption)
+        Assert.True(Col(g, "DnumA").Hidden)
+        Assert.True(Col(g, "WPX_IDII").Hidden)
+    End Sub
+
+    <Fact>
+    Public Sub ScreenSummarySavesAndRefusesOnceCheckedOut()
+        Reset()
+        Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-10','P6-S1','鼠标垫','A组','张','200')")
+        Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-12','P6-S2','鼠标垫','B组','李','100')")
+        Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('印刷','2026-03-12','P6-S3','杯垫','B组','李','100')")
+        Db.Exec("insert into TabScreenSum01(EngNum,GroupB,DW,Monthly,All_GX,AllLink,G_Price,KLNum) values('P6-S1','A组','张','202603','3','2',0.5,200)")
+        Dim y As New HZStore.Yield
+        Dim month As DateTimePicker = Picker(New Date(2026, 3, 15))
+        Dim g As New UltraGrid
+        g.DataSource = y.ScreenSum(month, "2026-03-01", "2026-03-31")
+        Dim t As DataTable = Rows(g)
+        Assert.Equal(2, t.Rows.Count)
+        Dim s1 As DataRow = t.Select("EngNum='P6-S1'")(0)
+        Assert.Equal(100D, CDec(s1("G_Money")))
+        Assert.Equal("3", s1("All_GX"))
+        Assert.Equal("false", s1("finishProject").ToString)
+        Dim s2 As DataRow = t.Select("EngNum='P6-S2'")(0)
+        Assert.True(IsDBNull(s2("G_Price")))
+        Assert.Empty(MsgBoxes.Capture(Sub() y.SaveScreenSum(g, month, "admin")))
+        s1("All_GX") = "4" : s1("G_Price") = 0.6D
+        s2("All_GX") = "1" : s2("KLNum") = "abc"
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() y.SaveScreenSum(g, month, "admin")))
+        Assert.Null(t.GetChanges)
+        Dim q As DataTable = Db.Table("select EngNum,GroupB,DW,Monthly,All_GX,G_Price,KLNum,CreatePsn from TabScreenSum01 order by EngNum")
+        Assert.Equal(2, q.Rows.Count)
+        Assert.Equal("4", q.Rows(0)("All_GX"))
+        Assert.Equal(0.6D, CDec(q.Rows(0)("G_Price")))
+        Assert.Equal("admin", q.Rows(0)("CreatePsn"))
+        Assert.Equal("B组", q.Rows(1)("GroupB"))
+        Assert.Equal("202603", q.Rows(1)("Monthly"))
+        Assert.Equal(0D, CDec(q.Rows(1)("KLNum")))
+        Assert.Equal(0D, CDec(q.Rows(1)("G_Price")))
+        Assert.Equal(120D, CDec(y.ScreenSum(month, "2026-03-01", "2026-03-31").Select("EngNum='P6-S1'")(0)("G_Money")))
+        Db.Exec("update TabScreenSum01 set Checkout=1 where Monthly='202603'")
+        s1("All_GX") = "9"
+        Assert.Equal({"此单已经结账"}, MsgBoxes.Capture(Sub() y.SaveScreenSum(g, month, "admin")))
+        Assert.Equal("4", Db.Table("select All_GX from TabScreenSum01 where EngNum='P6-S1'").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub TaskAllocationShowsDaysAndSavesTasks()
+        Reset()
+        Db.Exec("insert into TabTaskAgt(Documentary,EngNum,WPX_Name,GroupB,G_X,TaskMonth) values('张三','P6-T1','杯垫','A组','印刷','202603')")
+        Db.Exec("insert into TabTaskArrangement(EngNum,GroupB,PdtDate,CreateNumber,TaskMonth) values('P6-T1','A组','03',20,'202603')")
+        Db.Exec("insert into TabTaskArrangement(EngNum,GroupB,PdtDate,CreateNumber,TaskMonth) values('P6-T1','A组','05',30,'202603')")
+        Dim y As New HZStore.Yield
+        Dim month As DateTimePicker = Picker(New Date(2026, 3, 15))
+        Dim g As New UltraGrid
+        y.loadTaskAgt(g, month)
+        Dim t As DataTable = Rows(g)
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal(20, CInt(t.Rows(0)("3")))
+        Assert.Equal(30, CInt(t.Rows(0)("5")))
+        Assert.Equal(0, CInt(t.Rows(0)("31")))
+        Assert.Equal("跟单", Col(g, "Documentary").Header.Caption)
+        Assert.True(Col(g, "Id").Hidden)
+        Assert.True(Col(g, "EngNum1").Hidden)
+        Assert.Equal(50, Col(g, "1").Width)
+        t.Rows(0)("G_X") = "丝印" : t.Rows(0)("5") = 35 : t.Rows(0)("6") = 10
+        Dim n As DataRow = t.NewRow()
+        n("Documentary") = "李四" : n("EngNum") = "P6-T2" : n("WPX_Name") = "杯托" : n("GroupB") = "B组" : n("G_X") = "印刷" : n("1") = 5
+        t.Rows.Add(n)
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() y.SaveTask(g, month, "admin")))
+        Dim shown As DataTable = Rows(g)
+        Assert.Equal(2, shown.Rows.Count)
+        Dim r As DataRow = shown.Select("EngNum='P6-T1'")(0)
+        Assert.Equal("丝印", r("G_X"))
+        Assert.Equal(35, CInt(r("5")))
+        Assert.Equal(10, CInt(r("6")))
+        Assert.Equal(5, CInt(shown.Select("EngNum='P6-T2'")(0)("1")))
+        Dim a As DataTable = Db.Table("select EngNum,TaskMonth,CreatePsn from TabTaskAgt order by EngNum")
+        Assert.Equal(2, a.Rows.Count)
+        Assert.Equal("202603", a.Rows(1)("TaskMonth"))
+        Assert.Equal("admin", a.Rows(0)("CreatePsn"))
+        Assert.Equal(62, CInt(Db.Table("select count(*) from TabTaskArrangement").Rows(0)(0)))
+        Assert.Equal(20, CInt(Db.Table("select CreateNumber from TabTaskArrangement where EngNum='P6-T1' and PdtDate='03'").Rows(0)(0)))
+        Assert.Empty(MsgBoxes.Capture(Sub() y.SaveTask(g, month, "admin")))
     End Sub
 
 End Class
