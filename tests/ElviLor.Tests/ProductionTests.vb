@@ -102,6 +102,7 @@ Public Class ProductionTests
         Dim w As New HZStore.Warehouse
         Dim g As New UltraGrid
         Assert.Empty(MsgBoxes.Capture(Sub() w.SumStatistics("盈利分析", g, "")))
+        Assert.Equal(3, Rows(g).Rows.Count)
         Dim r As DataRow = Rows(g).Select("EngNum='P6-E1'")(0)
         Assert.Equal(100.0, CDbl(r("B_Money")))
         Assert.Equal(40.0, CDbl(r(" ")))
