@@ -429,6 +429,8 @@ Public Class Engine
             If i + 3 >= body.Count OrElse Not (body(i).Isw("SELECT") AndAlso body(i + 1).IsOp("*") AndAlso body(i + 2).Isw("FROM")) Then Return
             Dim j As Integer = i + 3
             members.Add(TSql.StripName(TSql.ReadChain(body, j, body.Count)))
+            If j < body.Count AndAlso body(j).Isw("AS") Then j += 1
+            If j < body.Count AndAlso body(j).IsName Then j += 1   ' a member's alias ("from T u", as a cut " union all " leaves)
             If j >= body.Count Then Exit While
             If j + 2 < body.Count AndAlso body(j).Isw("UNION") AndAlso body(j + 1).Isw("ALL") Then i = j + 2 Else Return
         End While
