@@ -81,7 +81,7 @@ Partial Public Class HZStore
             Dim sql As String = ""
             Dim dt As DataTable
             Dim strSQL As String = ""
-            sql = "select name from sysobjects where name=N' VTabProductionRecords ' and type ='V'"
+            sql = "select name from sysobjects where name=N'VTabProductionRecords' and type ='V'"
             If GGL.ExcScalar(sql) = "" Then
                 strSQL = "select name from sysobjects where name like 'TabProductionRecords%'"
                 str += ""
@@ -101,7 +101,7 @@ Partial Public Class HZStore
                 Dim dr As Object
                 Dim strA As String = ""
 
-                sql = "select name from sysobjects where name like 'VTabProductionRecords%'"
+                sql = "select name from sysobjects where name like 'TabProductionRecords%'"
                 For Each dr In GGL.dataset(sql).Tables(0).Rows
                     strA += " select * from " & dr(0) & vbNewLine
                     strA += " union all " & vbNewLine
