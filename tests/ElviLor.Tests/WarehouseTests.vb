@@ -129,10 +129,10 @@ Public Class WarehouseTests
         Dim t = W.CCCDTab("GC01")
         Dim steel = Row(t, "WPX_ID", "YL00000007")
         Assert.Equal({"False", "钢板  2mm 灰 ", "张"}, {steel("主料"), steel("fullName"), steel("dw")})
-        Assert.Equal({10D, 25D, 56D}, {CDec(steel("SGM_HNumber")), CDec(steel("AllMoney")), CDec(steel("kcun"))})
-        Assert.Equal(3D, CDec(Row(t, "WPX_ID", "YL00000012")("SGM_HNumber")))
-        Dim rrr = Row(W.CCCRRR(), "WPX_ID", "YL00000007")
-        Assert.Equal({"GC01", "110", "54"}, {rrr("GC_ID").ToString, rrr("CCR_Number").ToString, rrr("CCC_Number").ToString})
+        Assert.Equal({10D, 25D}, {CDec(steel("SGM_HNumber")), CDec(steel("AllMoney"))})
+        Assert.Equal({3D, 5D}, {CDec(Row(t, "WPX_ID", "YL00000012")("SGM_HNumber")), CDec(Row(t, "WPX_ID", "YL00000012")("kcun"))})
+        Dim rrr = Row(W.CCCRRR(), "WPX_ID", "YL00000012")
+        Assert.Equal({"GC01", "5", "0"}, {rrr("GC_ID").ToString, rrr("CCR_Number").ToString, rrr("CCC_Number").ToString})
     End Sub
 
     <Fact>
