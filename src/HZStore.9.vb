@@ -88,7 +88,7 @@ Partial Public Class HZStore
                 str += " create view [VTabProductionRecords] " & vbNewLine
                 str += "  as " & vbNewLine
                 dt = GGL.dataset(strSQL).Tables(0)
-                Dim strA As String = ""
+                Dim strA As String = " select * from [" & If(TabName, "").Replace("]", "]]") & "]" & vbNewLine & " union all" & vbNewLine
 
                 For Each dr In dt.Rows
                     strA += " select * from " & dr(0) & vbNewLine
@@ -99,7 +99,7 @@ Partial Public Class HZStore
             Else
                 str = " ALTER  view [VTabProductionRecords]  as  " & vbNewLine
                 Dim dr As Object
-                Dim strA As String = ""
+                Dim strA As String = " select * from [" & If(TabName, "").Replace("]", "]]") & "]" & vbNewLine & " union all" & vbNewLine
 
                 sql = "select name from sysobjects where name like 'TabProductionRecords%'"
                 For Each dr In GGL.dataset(sql).Tables(0).Rows

@@ -111,7 +111,7 @@ Public Class WarehouseTests
         Assert.Equal(1, GGL.ExcQSQL(y.CreateTab("TabProductionRecordsWH2", "insert into TabProductionRecordsWH2 (Production, EngNum) values ('二部', 'GC02')")))
         Assert.Equal(1, GGL.ExcQSQL(y.CreateTab("TabProductionRecordsWH1", "insert into TabProductionRecordsWH1 (Production, EngNum) values ('一部', 'GC03')")))
         Assert.Equal({"GC01", "GC03"}, Db.Table("select EngNum from VTabProductionRecords where Production = '一部' order by EngNum").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
-        Assert.Equal(1, Db.Table("select * from TabProductionRecordsWH2").Rows.Count)
+        Assert.Equal("二部", Db.Table("select Production from VTabProductionRecords where EngNum = 'GC02'").Rows(0)(0))
     End Sub
 
     <Fact>
