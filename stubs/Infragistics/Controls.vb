@@ -52,15 +52,3 @@ Namespace Infragistics.Win.UltraWinGrid
     End Class
 
 End Namespace
-
-Namespace Infragistics.Win.UltraWinEditors
-
-    ''' <summary>
-    ''' A text box. HRMPayroll.vb imports this namespace without using a type from it; a
-    ''' namespace only exists with a type in it.
-    ''' </summary>
-    Public Class UltraTextEditor
-        Inherits TextBox
-    End Class
-
-End Namespace
