@@ -155,7 +155,7 @@ Partial Public Class HZStore
             returnval &= ")  ON [PRIMARY] " & vbNewLine
             returnval &= ") ON [PRIMARY]" & vbNewLine
             returnval &= sqlValue & vbNewLine
-            returnval &= str & vbNewLine
+            returnval &= "exec('" & str.Replace("'", "''") & "')" & vbNewLine
             returnval &= "end " & vbNewLine
             returnval &= "else " & vbNewLine
             returnval &= "begin " & vbNewLine

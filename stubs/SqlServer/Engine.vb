@@ -87,20 +87,12 @@ Public Class Engine
                     tr.Vars(If(kv.Key.StartsWith("@"), kv.Key, "@" & kv.Key)) = kv.Value
                 Next
             End If
-            Dim stmts As List(Of Stmt)
-            Try
-                stmts = TSql.ParseBatch(TSql.Nest(TSql.Lex(If(batch, ""))))
-            Catch ex As Exception
-                Throw New EngineException(ex.Message, results)
-            End Try
             Try
                 Raw("BEGIN")
             Catch
             End Try
             Try
-                For Each s As Stmt In stmts
-                    Exec(s)
-                Next
+                RunBatch(batch)
             Catch ex As Exception
                 Commit()
                 Throw New EngineException(ErrText(ex), results)
@@ -108,6 +100,29 @@ Public Class Engine
             Commit()
             Return results
         End SyncLock
+    End Function
+
+    ' Parses and runs one batch; CREATE VIEW and ALTER VIEW must be the whole of theirs, as SQL Server compiles them.
+    Private Sub RunBatch(ByVal batch As String)
+        Dim stmts As List(Of Stmt) = TSql.ParseBatch(TSql.Nest(TSql.Lex(If(batch, ""))))
+        Dim view As String = Nothing
+        For Each s As Stmt In stmts
+            view = If(view, ViewIn(s))
+        Next
+        If view IsNot Nothing AndAlso (stmts.Count > 1 OrElse stmts(0).Kind <> "SQL") Then Throw New Exception("'" & view & "' must be the first statement in a query batch.")
+        For Each s As Stmt In stmts
+            Exec(s)
+        Next
+    End Sub
+
+    Private Shared Function ViewIn(ByVal s As Stmt) As String
+        If s Is Nothing Then Return Nothing
+        If s.Kind = "SQL" AndAlso s.Toks.Count > 1 AndAlso s.Toks(1).Isw("VIEW") AndAlso (s.Toks(0).Isw("CREATE") OrElse s.Toks(0).Isw("ALTER")) Then Return s.Toks(0).Text.ToUpperInvariant() & " VIEW"
+        Dim r As String = If(ViewIn(s.Body), ViewIn(s.ElseBody))
+        For Each c As Stmt In s.Children
+            r = If(r, ViewIn(c))
+        Next
+        Return r
     End Function
 
     Private Sub Commit()
@@ -185,7 +200,16 @@ Public Class Engine
             Case "USE", "PRINT", "COMMIT", "ROLLBACK", "SAVE", "GO", "RETURN"
                 ' nothing to do for the stand-in
             Case "EXEC", "EXECUTE"
-                Throw New Exception("Could not find stored procedure '" & If(t.Count > 1, t(1).Text, "") & "'.")
+                If t.Count <> 2 OrElse t(1).Kind <> Tok.PAREN Then Throw New Exception("Could not find stored procedure '" & If(t.Count > 1, t(1).Text, "") & "'.")
+                ' exec('...'): the string runs as a batch of its own, with variables of its own
+                Dim outer As TSql = tr
+                Dim text As Object = Scalar("SELECT " & tr.TExpr(t(1).Items, 0, t(1).Items.Count))
+                tr = New TSql
+                Try
+                    RunBatch(TVal.ToStr(text))
+                Finally
+                    tr = outer
+                End Try
             Case Else
                 Throw New Exception("Incorrect syntax near '" & t(0).Text & "'.")
         End Select
@@ -319,9 +343,10 @@ Public Class Engine
         Return CLng(Scalar("SELECT count(*) FROM main.sqlite_master WHERE type IN ('table','view') AND name = " & TSql.Q(name) & " COLLATE NOCASE")) > 0
     End Function
 
-    ' datetime columns keep 'yyyy-MM-dd HH:mm:ss' text whatever form the value came in; bit columns keep 0/1 ('True' -> 1); '' in a number column is 0.
+    ' datetime columns keep 'yyyy-MM-dd HH:mm:ss' text whatever form the value came in; bit columns keep 0/1 ('True' -> 1);
+    ' '' in an int, float or money column is 0, in a decimal or numeric column an error.
     Private Sub AddNormTriggers(ByVal o As TableOut)
-        Dim cond As New List(Of String), sets As New List(Of String), cols As New List(Of String)
+        Dim cond As New List(Of String), sets As New List(Of String), cols As New List(Of String), empty As New List(Of String)
         For Each c As String In o.DateCols
             Dim q As String = TSql.QI(c)
             cond.Add("NEW." & q & " COLLATE BINARY IS NOT tsql('dt', NEW." & q & ")")
@@ -340,8 +365,16 @@ Public Class Engine
             sets.Add(q & " = (CASE WHEN typeof(" & q & ") = 'text' AND trim(" & q & ") = '' THEN 0 ELSE " & q & " END)")
             cols.Add(q)
         Next
+        For Each c As String In o.DecCols
+            empty.Add("(typeof(NEW." & TSql.QI(c) & ") = 'text' AND trim(NEW." & TSql.QI(c) & ") = '')")
+            cols.Add(TSql.QI(c))
+        Next
         If cols.Count = 0 Then Return
-        Dim body As String = " WHEN " & String.Join(" OR ", cond) & " BEGIN UPDATE " & TSql.QI(o.Name) & " SET " & String.Join(", ", sets) & " WHERE rowid = NEW.rowid; END"
+        cond.AddRange(empty)
+        Dim body As String = " WHEN " & String.Join(" OR ", cond) & " BEGIN "
+        If empty.Count > 0 Then body &= "SELECT RAISE(ABORT, 'Error converting data type varchar to numeric.') WHERE " & String.Join(" OR ", empty) & "; "
+        If sets.Count > 0 Then body &= "UPDATE " & TSql.QI(o.Name) & " SET " & String.Join(", ", sets) & " WHERE rowid = NEW.rowid; "
+        body &= "END"
         Dim tmp As String = If(o.Temp, "TEMP ", "")
         Raw("CREATE " & tmp & "TRIGGER " & TSql.QI("tsqlnorm_i_" & o.Name) & " AFTER INSERT ON " & TSql.QI(o.Name) & body)
         Raw("CREATE " & tmp & "TRIGGER " & TSql.QI("tsqlnorm_u_" & o.Name) & " AFTER UPDATE OF " & String.Join(", ", cols) & " ON " & TSql.QI(o.Name) & body)

@@ -131,9 +131,11 @@ Public Module TVal
         Return CDbl(x) + CDbl(y)
     End Function
 
-    ' CAST/CONVERT to decimal(p,s), numeric or money: rounded half away from zero to the scale.
-    Public Function DecCast(ByVal v As Object, ByVal scale As Integer) As Object
+    ' CAST/CONVERT to decimal(p,s), numeric or money: rounded half away from zero to the scale;
+    ' '' is 0 only for money.
+    Public Function DecCast(ByVal v As Object, ByVal scale As Integer, ByVal money As Boolean) As Object
         If IsNul(v) Then Return DBNull.Value
+        If Not money AndAlso TypeOf v Is String AndAlso CStr(v).Trim() = "" Then Throw New Exception("Error converting data type varchar to numeric.")
         Dim r As Decimal = Math.Round(ToDecimal(v), scale, MidpointRounding.AwayFromZero)
         If scale = 0 AndAlso Math.Abs(r) < 9.0E+18 Then Return CLng(r)
         Return CDbl(r)
@@ -341,7 +343,10 @@ Public Class TsqlFunction
             Dim x As Object = Nothing
             Select Case CStr(a(0))
                 Case "add" : Return TVal.Add(a(1), a(2))
-                Case "dec" : Return TVal.DecCast(a(1), CInt(a(2)))
+                Case "dec" : Return TVal.DecCast(a(1), CInt(a(2)), a.Length > 3)
+                Case "nz"   ' a divisor: SQL Server stops at zero, where SQLite gives NULL
+                    If TVal.TryNum(a(1), x) AndAlso CDbl(x) = 0 Then Throw New Exception("Divide by zero error encountered.")
+                    Return a(1)
                 Case "str" : Return TVal.StrCast(a(1), CInt(a(2)), CInt(a(3)), CInt(a(4)))
                 Case "dt" : Return TVal.DtCast(a(1), a.Length > 2 AndAlso CInt(a(2)) = 1)
                 Case "datepart" : Return TVal.DatePart(a(1), a(2))

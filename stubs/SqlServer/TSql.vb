@@ -57,7 +57,7 @@ End Class
 Public Class TableOut
     Public Name As String, Sql As String, Temp As Boolean
     Public Seed As Long = 1
-    Public DateCols As New List(Of String), BitCols As New List(Of String), NumCols As New List(Of String)
+    Public DateCols As New List(Of String), BitCols As New List(Of String), NumCols As New List(Of String), DecCols As New List(Of String)
 End Class
 
 Public Class TSql
@@ -373,6 +373,7 @@ Public Class TSql
                 If g(ar(0)(0)).Isw("max") Then ts.P = 0 Else Integer.TryParse(g(ar(0)(0)).Text, ts.P)
             End If
             If ar.Count > 1 AndAlso ar(1)(1) > ar(1)(0) Then Integer.TryParse(g(ar(1)(0)).Text, ts.S)
+            If ar.Count > 1 AndAlso (ts.Name = "float" OrElse ts.Name = "real") Then Throw New Exception("Incorrect syntax near ','.")
         End If
         Return ts
     End Function
@@ -552,7 +553,8 @@ Public Class TSql
         While i + 1 < b AndAlso (t(i).IsOp("*") OrElse t(i).IsOp("/") OrElse t(i).IsOp("%"))
             Dim op As String = t(i).Text
             i += 1
-            acc = acc & " " & op & " " & ParseUnary(t, i, b)
+            Dim rhs As String = ParseUnary(t, i, b)
+            acc = acc & " " & op & " " & If(op = "*", rhs, "tsql('nz', " & rhs & ")")
         End While
         Return acc
     End Function
@@ -699,7 +701,7 @@ Public Class TSql
             Case "float", "real", "double" : Return "CAST(" & x & " AS REAL)"
             Case "int", "bigint", "smallint", "tinyint", "bit" : Return "CAST(" & x & " AS INTEGER)"
             Case "decimal", "numeric", "dec" : Return "tsql('dec', " & x & ", " & Math.Max(ts.S, 0) & ")"
-            Case "money", "smallmoney" : Return "tsql('dec', " & x & ", 4)"
+            Case "money", "smallmoney" : Return "tsql('dec', " & x & ", 4, 1)"
             Case "varchar", "nvarchar", "char", "nchar", "text", "ntext", "sysname", "xml"
                 Dim sc As Integer = If(inner.StartsWith("dec:"), CInt(inner.Substring(4)), -1)
                 Return "tsql('str', " & x & ", " & If(ts.P < 0, 30, ts.P) & ", " & sc & ", " & style & ")"
@@ -1085,7 +1087,8 @@ Public Class TSql
                     cols.Add(cs)
                     If coll = "TSQLDT" Then o.DateCols.Add(cn)
                     If decl = "TSQL_BIT_INT" Then o.BitCols.Add(cn)
-                    If decl = "TSQL_INT" OrElse decl = "TSQL_FLOAT" OrElse decl.StartsWith("TSQL_DECIMAL") OrElse decl.StartsWith("TSQL_MONEY") Then o.NumCols.Add(cn)
+                    If decl = "TSQL_INT" OrElse decl = "TSQL_FLOAT" OrElse decl.StartsWith("TSQL_MONEY") Then o.NumCols.Add(cn)
+                    If decl.StartsWith("TSQL_DECIMAL") Then o.DecCols.Add(cn)
                 End If
                 If colPk Then pk = New List(Of String)({cn})
             End If
