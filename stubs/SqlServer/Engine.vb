@@ -1,12 +1,7 @@
-' Stands in for Microsoft SQL Server (test stand-in only): runs each T-SQL batch that the TDS side
-' receives on a SQLite database (Mono.Data.Sqlite over libsqlite3), statement by statement, and
-' hands back SQL Server-shaped results.
-Option Strict Off
-Imports Microsoft.VisualBasic
-Imports System.IO
-Imports System.Text
+' Stands in for Microsoft SQL Server, for the tests and the example: runs each T-SQL batch that the
+' TDS side receives on a SQLite database (Mono.Data.Sqlite over libsqlite3), statement by statement,
+' and hands back SQL Server-shaped results.
 Imports System.Text.RegularExpressions
-Imports System.Collections.Generic
 Imports Mono.Data.Sqlite
 
 Public Class StatementResult
@@ -28,34 +23,24 @@ End Class
 
 Public Class Engine
     Private conn As SqliteConnection
-    Private ReadOnly gate As New Object
+    Private ReadOnly gate As New Object   ' one batch at a time, whichever connection sends it
     Private tr As TSql
     Private results As List(Of StatementResult)
-    Private Shared registered As Boolean
 
-    ' sysobjects / syscolumns over SQLite's own catalogue (ids are sqlite_master rowids).
+    ' sysobjects / syscolumns over SQLite's own catalogue (ids are sqlite_master rowids), with the columns the library reads.
     Private Const SysViews As String =
         "CREATE TEMP VIEW sysobjects AS SELECT m.rowid AS id, m.name COLLATE TSQLCI AS name, " &
-        "CASE m.type WHEN 'table' THEN 'U' ELSE 'V' END COLLATE TSQLCI AS xtype, CASE m.type WHEN 'table' THEN 'U' ELSE 'V' END COLLATE TSQLCI AS type, " &
-        "1 AS uid, 0 AS parent_obj, '1900-01-01 00:00:00' AS crdate FROM main.sqlite_master m " &
+        "CASE m.type WHEN 'table' THEN 'U' ELSE 'V' END COLLATE TSQLCI AS type FROM main.sqlite_master m " &
         "WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite!_%' ESCAPE '!';" &
-        "CREATE TEMP VIEW syscolumns AS SELECT m.rowid AS id, p.name COLLATE TSQLCI AS name, p.cid + 1 AS colorder, p.cid + 1 AS colid, " &
-        "p.type AS typename, CASE WHEN p.""notnull"" THEN 0 ELSE 1 END AS isnullable FROM main.sqlite_master m JOIN pragma_table_info(m.name, 'main') p " &
-        "WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite!_%' ESCAPE '!';" &
-        "CREATE TEMP VIEW sys_objects AS SELECT id AS object_id, name, type, CASE type WHEN 'U' THEN 'USER_TABLE' ELSE 'VIEW' END AS type_desc, 1 AS schema_id FROM sysobjects;" &
-        "CREATE TEMP VIEW sys_tables AS SELECT * FROM sys_objects WHERE type = 'U';" &
-        "CREATE TEMP VIEW sys_views AS SELECT * FROM sys_objects WHERE type = 'V';" &
-        "CREATE TEMP VIEW sys_columns AS SELECT id AS object_id, name, colorder AS column_id FROM syscolumns"
+        "CREATE TEMP VIEW syscolumns AS SELECT m.rowid AS id, p.name COLLATE TSQLCI AS name, p.cid + 1 AS colorder " &
+        "FROM main.sqlite_master m JOIN pragma_table_info(m.name, 'main') p " &
+        "WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite!_%' ESCAPE '!'"
 
+    ' One Engine a process: the program makes it once.
     Public Sub New(ByVal dbFile As String, ByVal schemaFile As String)
-        SyncLock GetType(Engine)
-            If Not registered Then
-                For Each ty As Type In {GetType(TsqlFunction), GetType(CollCi), GetType(CollDt)}
-                    SqliteFunction.RegisterFunction(ty)
-                Next
-                registered = True
-            End If
-        End SyncLock
+        For Each ty As Type In {GetType(TsqlFunction), GetType(CollCi), GetType(CollDt)}
+            SqliteFunction.RegisterFunction(ty)
+        Next
         Dim isNew As Boolean = Not File.Exists(dbFile)
         conn = New SqliteConnection("Data Source=" & dbFile & ";Version=3")
         conn.Open()
@@ -178,27 +163,22 @@ Public Class Engine
     Private Sub ExecSql(ByVal t As List(Of Tok))
         Dim target As String = Nothing
         Select Case If(t(0).Kind = Tok.WORD, t(0).Text.ToUpperInvariant(), "")
-            Case "SELECT" : ExecSelect(t)
-            Case "INSERT" : ExecDml(tr.TInsert(t, target), "INSERT")
-            Case "UPDATE" : ExecDml(tr.TUpdate(t, target), "UPDATE")
-            Case "DELETE" : ExecDml(tr.TDelete(t, target), "DELETE")
-            Case "TRUNCATE"
-                Dim i As Integer = 2
-                Raw("DELETE FROM " & TSql.QI(TSql.StripName(TSql.ReadChain(t, i, t.Count))))
-                results.Add(New StatementResult)
-            Case "CREATE" : ExecCreate(t)
+            Case "SELECT"
+                ExecSelect(t)
+            Case "INSERT"
+                ExecDml(tr.TInsert(t, target), "INSERT")
+            Case "UPDATE"
+                ExecDml(tr.TUpdate(t, target), "UPDATE")
+            Case "DELETE"
+                ExecDml(tr.TDelete(t, target), "DELETE")
+            Case "CREATE"
+                ExecCreate(t)
             Case "ALTER"
                 If Not (t.Count > 1 AndAlso t(1).Isw("VIEW")) Then Throw New Exception("ALTER " & If(t.Count > 1, t(1).Text.ToUpperInvariant(), "") & " is not supported by the SQL Server stand-in (ALTER VIEW is).")
                 ExecView(t, 2, True)
                 results.Add(New StatementResult)
-            Case "DROP" : ExecDrop(t)
-            Case "DECLARE" : ExecDeclare(t)
-            Case "SET"
-                If t.Count > 2 AndAlso t(1).Kind = Tok.VAR AndAlso t(2).IsOp("=") Then
-                    tr.Vars(t(1).Text) = Scalar("SELECT " & tr.TExpr(t, 3, t.Count))
-                End If
-            Case "USE", "PRINT", "COMMIT", "ROLLBACK", "SAVE", "GO", "RETURN"
-                ' nothing to do for the stand-in
+            Case "DROP"
+                ExecDrop(t)
             Case "EXEC", "EXECUTE"
                 If t.Count <> 2 OrElse t(1).Kind <> Tok.PAREN Then Throw New Exception("Could not find stored procedure '" & If(t.Count > 1, t(1).Text, "") & "'.")
                 ' exec('...'): the string runs as a batch of its own, with variables of its own
@@ -219,7 +199,6 @@ Public Class Engine
         TVal.RowCounter = 0
         Dim n As Integer = Raw(sql)
         If TVal.RowCounter > 0 Then n = TVal.RowCounter   ' rows that went through a partitioned view's triggers
-        tr.LastRowCount = n
         results.Add(New StatementResult With {.Command = cmd, .RowCount = n})
     End Sub
 
@@ -249,24 +228,11 @@ Public Class Engine
             Raw("CREATE " & If(nm.StartsWith("#"), "TEMP ", "") & "TABLE " & TSql.QI(nm) & " (" & String.Join(", ", defs) & ")")
             Raw("INSERT INTO " & TSql.QI(nm) & " " & sel.Sql)
             Dim n As Integer = CInt(Scalar("SELECT count(*) FROM " & TSql.QI(nm)))
-            tr.LastRowCount = n
             results.Add(New StatementResult With {.Command = "INSERT", .RowCount = n})
-            Return
-        End If
-        If sel.AssignVars.Count > 0 Then
-            Dim r As StatementResult = RunQuery(sel.Sql, sel)
-            If r.Rows.Count > 0 Then
-                Dim lastRow As Object() = r.Rows(r.Rows.Count - 1)
-                For k As Integer = 0 To Math.Min(sel.AssignVars.Count, lastRow.Length) - 1
-                    tr.Vars(sel.AssignVars(k)) = lastRow(k)
-                Next
-            End If
-            tr.LastRowCount = r.Rows.Count
             Return
         End If
         Dim res As StatementResult = RunQuery(sel.Sql, sel)
         results.Add(res)
-        tr.LastRowCount = res.RowCount
         If sel.ComputeSql IsNot Nothing Then results.Add(RunQuery(sel.ComputeSql, Nothing, sel.ComputeNames))
     End Sub
 
@@ -331,9 +297,7 @@ Public Class Engine
             If o.Seed <> 1 Then Raw("INSERT INTO " & If(o.Temp, "temp", "main") & ".sqlite_sequence(name, seq) VALUES(" & TSql.Q(o.Name) & ", " & (o.Seed - 1) & ")")
         ElseIf t(1).Isw("VIEW") Then
             ExecView(t, 2, False)
-        ElseIf t(1).Isw("INDEX") OrElse t(1).Isw("UNIQUE") OrElse t(1).Isw("CLUSTERED") OrElse t(1).Isw("NONCLUSTERED") Then
-            Raw(tr.TCreateIndex(t, 1))
-        ElseIf Not (t(1).Isw("PROCEDURE") OrElse t(1).Isw("PROC") OrElse t(1).Isw("FUNCTION") OrElse t(1).Isw("TRIGGER") OrElse t(1).Isw("SCHEMA")) Then
+        Else
             Throw New Exception("Incorrect syntax near '" & t(1).Text & "'.")
         End If
         results.Add(New StatementResult)
@@ -384,49 +348,16 @@ Public Class Engine
         Return "(CASE WHEN " & q & " IS NULL THEN NULL WHEN lower(" & q & ") IN ('true','false') THEN (lower(" & q & ") = 'true') WHEN CAST(" & q & " AS REAL) <> 0 THEN 1 ELSE 0 END)"
     End Function
 
+    ' DROP TABLE, of a table the batch made (SELECT ... INTO #t).
     Private Sub ExecDrop(ByVal t As List(Of Tok))
-        If t.Count < 3 Then Throw New Exception("Incorrect syntax near 'DROP'.")
-        Dim kind As String = t(1).Text.ToUpperInvariant()
+        If t.Count < 3 OrElse Not t(1).Isw("TABLE") Then Throw New Exception("Incorrect syntax near 'DROP'.")
         Dim i As Integer = 2
-        Dim ifExists As Boolean = False
-        If i + 1 < t.Count AndAlso t(i).Isw("IF") AndAlso t(i + 1).Isw("EXISTS") Then ifExists = True : i += 2
-        While i < t.Count
-            Dim p As List(Of String) = TSql.ReadChain(t, i, t.Count)
-            Dim name As String = TSql.StripName(p)
-            If kind = "INDEX" Then
-                Dim tbl As String = If(p.Count > 1, p(p.Count - 2), "")
-                If i + 1 < t.Count AndAlso t(i).Isw("ON") Then
-                    i += 1
-                    tbl = TSql.StripName(TSql.ReadChain(t, i, t.Count))
-                End If
-                Raw("DROP INDEX IF EXISTS " & TSql.QI(tbl & "_" & name))
-            ElseIf kind = "TABLE" OrElse kind = "VIEW" Then
-                Dim exists As Boolean = CLng(Scalar("SELECT count(*) FROM " & If(name.StartsWith("#"), "temp.sqlite_temp_master", "main.sqlite_master") &
-                    " WHERE type = " & TSql.Q(kind.ToLowerInvariant()) & " AND name = " & TSql.Q(name) & " COLLATE NOCASE")) > 0
-                If exists Then
-                    Raw("DROP " & kind & " " & TSql.QI(name))
-                ElseIf Not ifExists Then
-                    Throw New Exception("Cannot drop the " & kind.ToLowerInvariant() & " '" & name & "', because it does not exist or you do not have permission.")
-                End If
-            End If
-            If i < t.Count AndAlso t(i).IsOp(",") Then i += 1 Else Exit While
-        End While
+        Dim name As String = TSql.StripName(TSql.ReadChain(t, i, t.Count))
+        Dim exists As Boolean = CLng(Scalar("SELECT count(*) FROM " & If(name.StartsWith("#"), "temp.sqlite_temp_master", "main.sqlite_master") &
+            " WHERE type = 'table' AND name = " & TSql.Q(name) & " COLLATE NOCASE")) > 0
+        If Not exists Then Throw New Exception("Cannot drop the table '" & name & "', because it does not exist or you do not have permission.")
+        Raw("DROP TABLE " & TSql.QI(name))
         results.Add(New StatementResult)
-    End Sub
-
-    Private Sub ExecDeclare(ByVal t As List(Of Tok))
-        For Each r As Integer() In TSql.SplitTop(t, 1, t.Count, ",")
-            If r(1) <= r(0) OrElse t(r(0)).Kind <> Tok.VAR Then Throw New Exception("Incorrect syntax near 'DECLARE'.")
-            Dim v As Object = DBNull.Value
-            For k As Integer = r(0) + 1 To r(1) - 1
-                If t(k).IsOp("=") Then
-                    v = Scalar("SELECT " & tr.TExpr(t, k + 1, r(1)))
-                    Exit For
-                End If
-                If t(k).Isw("TABLE") Then Throw New Exception("Table variables are not supported by the SQL Server stand-in.")
-            Next
-            tr.Vars(t(r(0)).Text) = v
-        Next
     End Sub
 
     ' CREATE VIEW / ALTER VIEW (drop and create); a union of yearly tables gets partitioned-view triggers.

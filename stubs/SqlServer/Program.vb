@@ -13,7 +13,6 @@ Module Program
         End If
         Dim port As Integer = Integer.Parse(args(0))
         Dim db As New Engine(args(1), args(2))
-        Dim engineLock As New Object()
         Dim listener As New TcpListener(IPAddress.Loopback, port)
         listener.Start()
         Console.WriteLine("listening on " & port)
@@ -23,7 +22,7 @@ Module Program
             Dim client As TcpClient = listener.AcceptTcpClient()
             client.NoDelay = True
             spid += 1
-            Dim conn As New TdsConnection(client, db, engineLock, spid)
+            Dim conn As New TdsConnection(client, db, spid)
             Dim t As New Thread(AddressOf conn.Run)
             t.IsBackground = True
             t.Start()

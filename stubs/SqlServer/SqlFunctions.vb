@@ -1,13 +1,9 @@
-' Stands in for Microsoft SQL Server (test stand-in only): the T-SQL functions, conversions and
-' collations that the SQLite-backed engine registers, so that translated statements keep SQL
-' Server's meaning (+ on strings and numbers, CAST rounding, CONVERT styles, case-insensitive text,
-' datetime text compared as dates).
-Option Strict Off
-Imports Microsoft.VisualBasic
+' Stands in for Microsoft SQL Server, for the tests and the example: the T-SQL functions,
+' conversions and collations that the SQLite-backed engine registers, so that translated statements
+' keep SQL Server's meaning (+ on strings and numbers, CAST rounding, CONVERT styles, case-insensitive
+' text, datetime text compared as dates).
 Imports System.Globalization
-Imports System.Text
 Imports System.Text.RegularExpressions
-Imports System.Collections.Generic
 Imports Mono.Data.Sqlite
 
 Public Module TVal
@@ -40,7 +36,8 @@ Public Module TVal
         Dim t As String = s.Trim()
         Dim ok As Boolean
         If t = "" Then
-            d = Base1900 : ok = True
+            d = Base1900
+            ok = True
         Else
             ok = Date.TryParseExact(t, Formats, Inv, DateTimeStyles.AllowWhiteSpaces, d)
             If Not ok AndAlso Regex.IsMatch(t, "[-/:年]") Then ok = Date.TryParse(t, Inv, DateTimeStyles.AllowWhiteSpaces, d)
@@ -58,9 +55,15 @@ Public Module TVal
     End Function
 
     Public Function AsDate(ByVal v As Object, ByRef d As Date) As Boolean
-        If TypeOf v Is Date Then d = v : Return True
+        If TypeOf v Is Date Then
+            d = v
+            Return True
+        End If
         If TypeOf v Is String Then Return TryDate(v, d)
-        If TypeOf v Is Long OrElse TypeOf v Is Double Then d = Base1900.AddDays(CDbl(v)) : Return True
+        If TypeOf v Is Long OrElse TypeOf v Is Double Then
+            d = Base1900.AddDays(CDbl(v))
+            Return True
+        End If
         Return False
     End Function
 
@@ -83,14 +86,29 @@ Public Module TVal
 
     ' Number from a value: Long or Double; False when the text is not a number.
     Public Function TryNum(ByVal v As Object, ByRef r As Object) As Boolean
-        If TypeOf v Is Long OrElse TypeOf v Is Double Then r = v : Return True
-        If TypeOf v Is Decimal Then r = CDbl(v) : Return True
+        If TypeOf v Is Long OrElse TypeOf v Is Double Then
+            r = v
+            Return True
+        End If
+        If TypeOf v Is Decimal Then
+            r = CDbl(v)
+            Return True
+        End If
         If TypeOf v Is String Then
             Dim s As String = CStr(v).Trim()
             Dim l As Long, d As Double
-            If s = "" Then r = 0L : Return True
-            If Long.TryParse(s, NumberStyles.AllowLeadingSign, Inv, l) Then r = l : Return True
-            If Double.TryParse(s, NumberStyles.Float, Inv, d) Then r = d : Return True
+            If s = "" Then
+                r = 0L
+                Return True
+            End If
+            If Long.TryParse(s, NumberStyles.AllowLeadingSign, Inv, l) Then
+                r = l
+                Return True
+            End If
+            If Double.TryParse(s, NumberStyles.Float, Inv, d) Then
+                r = d
+                Return True
+            End If
         End If
         Return False
     End Function
@@ -174,78 +192,6 @@ Public Module TVal
         Dim d As Date
         If Not AsDate(v, d) Then Throw New Exception("Conversion failed when converting date and/or time from character string.")
         If dateOnly Then d = d.Date
-        Return FmtDate(d)
-    End Function
-
-    Private ReadOnly Units As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"year", "y"}, {"yy", "y"},
-        {"yyyy", "y"}, {"quarter", "q"}, {"qq", "q"}, {"q", "q"}, {"month", "m"}, {"mm", "m"}, {"m", "m"}, {"dayofyear", "dy"},
-        {"dy", "dy"}, {"y", "dy"}, {"day", "d"}, {"dd", "d"}, {"d", "d"}, {"week", "wk"}, {"wk", "wk"}, {"ww", "wk"},
-        {"weekday", "dw"}, {"dw", "dw"}, {"w", "dw"}, {"hour", "h"}, {"hh", "h"}, {"minute", "mi"}, {"mi", "mi"}, {"n", "mi"},
-        {"second", "s"}, {"ss", "s"}, {"s", "s"}, {"millisecond", "ms"}, {"ms", "ms"}}
-
-    Private Function Unit(ByVal u As Object) As String
-        If Units.ContainsKey(CStr(u)) Then Return Units(CStr(u))
-        Throw New Exception("'" & CStr(u) & "' is not a recognized datepart option.")
-    End Function
-
-    Public Function DatePart(ByVal u As Object, ByVal v As Object) As Object
-        If IsNul(v) Then Return DBNull.Value
-        Dim d As Date
-        If Not AsDate(v, d) Then Throw New Exception("Conversion failed when converting date and/or time from character string.")
-        Select Case Unit(u)
-            Case "y" : Return CLng(d.Year)
-            Case "q" : Return CLng((d.Month - 1) \ 3 + 1)
-            Case "m" : Return CLng(d.Month)
-            Case "dy" : Return CLng(d.DayOfYear)
-            Case "d" : Return CLng(d.Day)
-            Case "wk" : Return CLng((d.DayOfYear + CInt(New Date(d.Year, 1, 1).DayOfWeek) - 1) \ 7 + 1)
-            Case "dw" : Return CLng(d.DayOfWeek) + 1
-            Case "h" : Return CLng(d.Hour)
-            Case "mi" : Return CLng(d.Minute)
-            Case "s" : Return CLng(d.Second)
-            Case Else : Return CLng(d.Millisecond)
-        End Select
-    End Function
-
-    Public Function DateDiff(ByVal u As Object, ByVal a As Object, ByVal b As Object) As Object
-        If IsNul(a) OrElse IsNul(b) Then Return DBNull.Value
-        Dim x, y As Date
-        If Not AsDate(a, x) OrElse Not AsDate(b, y) Then Throw New Exception("Conversion failed when converting date and/or time from character string.")
-        Select Case Unit(u)
-            Case "y" : Return CLng(y.Year - x.Year)
-            Case "q" : Return CLng((y.Year * 4 + (y.Month - 1) \ 3) - (x.Year * 4 + (x.Month - 1) \ 3))
-            Case "m" : Return CLng((y.Year * 12 + y.Month) - (x.Year * 12 + x.Month))
-            Case "d", "dy", "dw" : Return CLng((y.Date - x.Date).TotalDays)
-            Case "wk" : Return CLng(Math.Floor((y.Date.AddDays(-CInt(y.DayOfWeek)) - x.Date.AddDays(-CInt(x.DayOfWeek))).TotalDays / 7))
-            Case "h" : Return CLng(Math.Floor((Trunc(y, 36000000000L) - Trunc(x, 36000000000L)).TotalHours))
-            Case "mi" : Return CLng(Math.Floor((Trunc(y, 600000000L) - Trunc(x, 600000000L)).TotalMinutes))
-            Case "s" : Return CLng(Math.Floor((Trunc(y, 10000000L) - Trunc(x, 10000000L)).TotalSeconds))
-            Case Else : Return CLng((y - x).TotalMilliseconds)
-        End Select
-    End Function
-
-    Private Function Trunc(ByVal d As Date, ByVal ticks As Long) As Date
-        Return New Date(d.Ticks - d.Ticks Mod ticks)
-    End Function
-
-    Public Function DateAdd(ByVal u As Object, ByVal n As Object, ByVal v As Object) As Object
-        If IsNul(n) OrElse IsNul(v) Then Return DBNull.Value
-        Dim d As Date
-        If Not AsDate(v, d) Then Throw New Exception("Conversion failed when converting date and/or time from character string.")
-        Dim k As Object = Nothing
-        If Not TryNum(n, k) Then Throw New Exception("Argument data type varchar is invalid for argument 2 of dateadd function.")
-        Dim i As Integer = CInt(Math.Truncate(CDbl(k)))
-        Select Case Unit(u)
-            Case "y" : d = d.AddYears(i)
-            Case "q" : d = d.AddMonths(3 * i)
-            Case "m" : d = d.AddMonths(i)
-            Case "wk" : d = d.AddDays(7 * i)
-            Case "h" : d = d.AddHours(i)
-            Case "mi" : d = d.AddMinutes(i)
-            Case "s" : d = d.AddSeconds(i)
-            Case "ms" : d = d.AddMilliseconds(i)
-            Case Else : d = d.AddDays(i)
-        End Select
         Return FmtDate(d)
     End Function
 
@@ -342,17 +288,19 @@ Public Class TsqlFunction
         Try
             Dim x As Object = Nothing
             Select Case CStr(a(0))
-                Case "add" : Return TVal.Add(a(1), a(2))
-                Case "dec" : Return TVal.DecCast(a(1), CInt(a(2)), a.Length > 3)
+                Case "add"
+                    Return TVal.Add(a(1), a(2))
+                Case "dec"
+                    Return TVal.DecCast(a(1), CInt(a(2)), a.Length > 3)
                 Case "nz"   ' a divisor: SQL Server stops at zero, where SQLite gives NULL
                     If TVal.TryNum(a(1), x) AndAlso CDbl(x) = 0 Then Throw New Exception("Divide by zero error encountered.")
                     Return a(1)
-                Case "str" : Return TVal.StrCast(a(1), CInt(a(2)), CInt(a(3)), CInt(a(4)))
-                Case "dt" : Return TVal.DtCast(a(1), a.Length > 2 AndAlso CInt(a(2)) = 1)
-                Case "datepart" : Return TVal.DatePart(a(1), a(2))
-                Case "datediff" : Return TVal.DateDiff(a(1), a(2), a(3))
-                Case "dateadd" : Return TVal.DateAdd(a(1), a(2), a(3))
-                Case "newid" : Return Guid.NewGuid().ToString().ToUpperInvariant()
+                Case "str"
+                    Return TVal.StrCast(a(1), CInt(a(2)), CInt(a(3)), CInt(a(4)))
+                Case "dt"
+                    Return TVal.DtCast(a(1), a.Length > 2 AndAlso CInt(a(2)) = 1)
+                Case "newid"
+                    Return Guid.NewGuid().ToString().ToUpperInvariant()
                 Case "numeq"   ' a number and a text that reads as the same number
                     Dim y As Object = Nothing
                     If (TypeOf a(1) Is String) = (TypeOf a(2) Is String) OrElse Not TVal.TryNum(a(1), x) OrElse Not TVal.TryNum(a(2), y) Then Return 0L
@@ -360,30 +308,11 @@ Public Class TsqlFunction
                 Case "rowcount"   ' once per row, from the INSTEAD OF triggers of partitioned views
                     TVal.RowCounter += 1
                     Return 0L
-                Case "right"
+                Case Else   ' right
                     If TVal.IsNul(a(1)) OrElse TVal.IsNul(a(2)) Then Return DBNull.Value
                     Dim s As String = TVal.ToStr(a(1))
                     Dim n As Integer = Math.Max(CInt(a(2)), 0)
                     Return If(n >= s.Length, s, s.Substring(s.Length - n))
-                Case "charindex"
-                    If TVal.IsNul(a(1)) OrElse TVal.IsNul(a(2)) Then Return DBNull.Value
-                    Dim s As String = TVal.ToStr(a(2))
-                    Dim start As Integer = If(a.Length > 3 AndAlso Not TVal.IsNul(a(3)), Math.Max(CInt(a(3)) - 1, 0), 0)
-                    If start > s.Length Then Return 0L
-                    Return CLng(s.IndexOf(TVal.ToStr(a(1)), start, StringComparison.OrdinalIgnoreCase) + 1)
-                Case "isnumeric"
-                    If TVal.IsNul(a(1)) OrElse (TypeOf a(1) Is String AndAlso CStr(a(1)).Trim() = "") Then Return 0L
-                    Return If(TVal.TryNum(a(1), x), 1L, 0L)
-                Case Else   ' floor, ceiling, power
-                    If TVal.IsNul(a(1)) Then Return DBNull.Value
-                    If Not TVal.TryNum(a(1), x) Then Throw New Exception("Error converting data type varchar to float.")
-                    If CStr(a(0)) = "floor" Then Return If(TypeOf x Is Long, x, CObj(Math.Floor(CDbl(x))))
-                    If CStr(a(0)) = "ceiling" Then Return If(TypeOf x Is Long, x, CObj(Math.Ceiling(CDbl(x))))
-                    Dim y As Object = Nothing
-                    If a.Length < 3 OrElse Not TVal.TryNum(a(2), y) Then Return DBNull.Value
-                    Dim r As Double = Math.Pow(CDbl(x), CDbl(y))
-                    If TypeOf x Is Long AndAlso TypeOf y Is Long AndAlso Math.Abs(r) < 9.0E+18 Then Return CLng(r)
-                    Return r
             End Select
         Catch ex As Exception
             Return ex

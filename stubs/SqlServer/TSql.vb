@@ -1,10 +1,6 @@
-' Stands in for Microsoft SQL Server (test stand-in only): reads a T-SQL batch (tokens, statements,
-' IF/BEGIN/END) and rewrites each statement into SQLite's SQL with SQL Server's meaning.
-Option Strict Off
-Imports Microsoft.VisualBasic
-Imports System.Text
+' Stands in for Microsoft SQL Server, for the tests and the example: reads a T-SQL batch (tokens,
+' statements, IF/BEGIN/END) and rewrites each statement into SQLite's SQL with SQL Server's meaning.
 Imports System.Globalization
-Imports System.Collections.Generic
 
 Public Class Tok
     Public Const WORD As Integer = 1, QID As Integer = 2, STR As Integer = 3, NUM As Integer = 4
@@ -32,7 +28,7 @@ Public Class Tok
 End Class
 
 Public Class Stmt
-    Public Kind As String          ' IF, BLOCK, SQL, NOP
+    Public Kind As String          ' IF, BLOCK, SQL
     Public Toks As New List(Of Tok) ' SQL: the statement; IF: the condition
     Public Body As Stmt, ElseBody As Stmt
     Public Children As New List(Of Stmt)
@@ -46,7 +42,6 @@ Public Class SelInfo
     Public Into As String                   ' SELECT ... INTO target
     Public ComputeSql As String             ' COMPUTE sum(...): the query for the extra result set
     Public ComputeNames As New List(Of String)
-    Public AssignVars As New List(Of String) ' SELECT @v = ...
 End Class
 
 Public Class TypeSp
@@ -66,14 +61,12 @@ Public Class TSql
         "VALUES SET INSERT UPDATE DELETE CREATE ALTER DROP TABLE VIEW IF BEGIN DESC ASC COMPUTE ESCAPE WITH DECLARE " &
         "EXCEPT INTERSECT COLLATE PERCENT OPTION FOR OVER").Split(" "c), StringComparer.OrdinalIgnoreCase)
     Private Shared ReadOnly DbNames As New HashSet(Of String)({"", "dbo", "HZstore", "HZHRM", "master", "tempdb"}, StringComparer.OrdinalIgnoreCase)
-    Private Shared ReadOnly StmtWords As New HashSet(Of String)(("END ELSE GO IF BEGIN DECLARE PRINT EXEC EXECUTE TRUNCATE USE COMMIT " &
-        "ROLLBACK RETURN WHILE INSERT DELETE CREATE ALTER DROP UPDATE SET SELECT").Split(" "c), StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly StmtWords As New HashSet(Of String)("END ELSE IF BEGIN EXEC EXECUTE INSERT DELETE CREATE ALTER DROP UPDATE SELECT".Split(" "c), StringComparer.OrdinalIgnoreCase)
     Private Shared ReadOnly ClauseWords As New HashSet(Of String)({"INTO", "FROM", "WHERE", "GROUP", "HAVING", "ORDER", "OPTION", "COMPUTE", "FOR"}, StringComparer.OrdinalIgnoreCase)
     Public Const GetDateSql As String = "strftime('%Y-%m-%d %H:%M:%f','now','localtime')"
     Private Shared ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
 
-    Public Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-    Public LastRowCount As Integer
+    Public Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)   ' the parameters of sp_executesql
 
 #Region "tokens and statements"
     Public Shared Function Lex(ByVal s As String) As List(Of Tok)
@@ -92,9 +85,11 @@ Public Class TSql
                 Do
                     If i >= n Then Throw New Exception("Missing end comment mark '*/'.")
                     If s(i) = "/"c AndAlso i + 1 < n AndAlso s(i + 1) = "*"c Then
-                        depth += 1 : i += 2
+                        depth += 1
+                        i += 2
                     ElseIf s(i) = "*"c AndAlso i + 1 < n AndAlso s(i + 1) = "/"c Then
-                        depth -= 1 : i += 2
+                        depth -= 1
+                        i += 2
                         If depth = 0 Then Exit Do
                     Else
                         i += 1
@@ -155,12 +150,15 @@ Public Class TSql
             If i >= s.Length Then Throw New Exception("Unclosed quotation mark after the character string '" & sb.ToString() & "'.")
             If s(i) = close Then
                 If i + 1 < s.Length AndAlso s(i + 1) = close Then
-                    sb.Append(close) : i += 2
+                    sb.Append(close)
+                    i += 2
                 Else
-                    i += 1 : Exit Do
+                    i += 1
+                    Exit Do
                 End If
             Else
-                sb.Append(s(i)) : i += 1
+                sb.Append(s(i))
+                i += 1
             End If
         Loop
         Return sb.ToString()
@@ -175,7 +173,9 @@ Public Class TSql
             If t.IsOp("(") OrElse t.Isw("CASE") Then
                 Dim g As New Tok(If(t.Kind = Tok.OP, Tok.PAREN, Tok.CASEG), t.Text)
                 g.Items = New List(Of Tok)
-                cur.Add(g) : stack.Push(g) : cur = g.Items
+                cur.Add(g)
+                stack.Push(g)
+                cur = g.Items
             ElseIf t.IsOp(")") OrElse (t.Isw("END") AndAlso stack.Count > 0 AndAlso stack.Peek().Kind = Tok.CASEG) Then
                 If stack.Count = 0 OrElse (t.Kind = Tok.OP AndAlso stack.Peek().Kind <> Tok.PAREN) Then Throw New Exception("Incorrect syntax near ')'.")
                 stack.Pop()
@@ -212,7 +212,8 @@ Public Class TSql
             Dim st As New Stmt With {.Kind = "IF"}
             i += 1
             While i < t.Count AndAlso Not (t(i).Kind = Tok.WORD AndAlso StmtWords.Contains(t(i).Text))
-                st.Toks.Add(t(i)) : i += 1
+                st.Toks.Add(t(i))
+                i += 1
             End While
             If st.Toks.Count = 0 Then Throw New Exception("Incorrect syntax near the keyword 'IF'.")
             st.Body = ParseStmt(t, i)
@@ -223,32 +224,28 @@ Public Class TSql
                 st.ElseBody = ParseStmt(t, i)
             End If
             Return st
-        ElseIf x.Isw("BEGIN") AndAlso i + 1 < t.Count AndAlso (t(i + 1).Isw("TRAN") OrElse t(i + 1).Isw("TRANSACTION")) Then
-            i += 2
-            If i < t.Count AndAlso t(i).IsName AndAlso Not StmtWords.Contains(t(i).Text) Then i += 1
-            Return New Stmt With {.Kind = "NOP"}
         ElseIf x.Isw("BEGIN") Then
             Dim b As New Stmt With {.Kind = "BLOCK"}
             i += 1
             Do
                 SkipSemis(t, i)
                 If i >= t.Count Then Throw New Exception("Incorrect syntax near 'BEGIN': END is missing.")
-                If t(i).Isw("END") Then i += 1 : Exit Do
+                If t(i).Isw("END") Then
+                    i += 1
+                    Exit Do
+                End If
                 Dim c As Stmt = ParseStmt(t, i)
                 If c IsNot Nothing Then b.Children.Add(c)
             Loop
             Return b
         ElseIf x.Isw("END") OrElse x.Isw("ELSE") Then
             Throw New Exception("Incorrect syntax near the keyword '" & x.Text.ToUpperInvariant() & "'.")
-        ElseIf x.Isw("GO") Then
-            i += 1
-            Return Nothing
         End If
         Dim st2 As New Stmt With {.Kind = "SQL"}
         st2.Toks.Add(x)
         i += 1
         Dim k As String = x.Text.ToUpperInvariant()
-        Dim seenSet As Boolean = False, seenBody As Boolean = False
+        Dim seenBody As Boolean = False
         While i < t.Count
             Dim y As Tok = t(i)
             If y.IsOp(";") Then Exit While
@@ -256,15 +253,10 @@ Public Class TSql
                 Dim prev As Tok = st2.Toks(st2.Toks.Count - 1)
                 Dim w As String = y.Text.ToUpperInvariant()
                 Dim cont As Boolean = False
-                If w = "SET" Then
-                    cont = (k = "UPDATE" AndAlso Not seenSet)
-                    seenSet = True
-                ElseIf w = "SELECT" Then
+                If w = "SELECT" Then
                     cont = prev.Isw("UNION") OrElse prev.Isw("ALL") OrElse prev.Isw("EXCEPT") OrElse prev.Isw("INTERSECT") OrElse
                         (k = "INSERT" AndAlso Not seenBody) OrElse ((k = "CREATE" OrElse k = "ALTER") AndAlso prev.Isw("AS"))
                     seenBody = seenBody OrElse k = "INSERT"
-                ElseIf w = "IF" Then
-                    cont = (k = "DROP")
                 End If
                 If Not cont Then Exit While
             End If
@@ -308,7 +300,10 @@ Public Class TSql
         If b <= a Then Return r
         Dim s As Integer = a
         For i As Integer = a To b - 1
-            If t(i).IsOp(sep) Then r.Add(New Integer() {s, i}) : s = i + 1
+            If t(i).IsOp(sep) Then
+                r.Add(New Integer() {s, i})
+                s = i + 1
+            End If
         Next
         r.Add(New Integer() {s, b})
         Return r
@@ -332,11 +327,15 @@ Public Class TSql
         While i + 1 < b AndAlso t(i).IsOp(".")
             Dim nx As Tok = t(i + 1)
             If nx.Kind = Tok.WORD OrElse nx.Kind = Tok.QID Then
-                p.Add(nx.Text) : i += 2
+                p.Add(nx.Text)
+                i += 2
             ElseIf nx.IsOp("*") Then
-                p.Add("*") : i += 2 : Exit While
+                p.Add("*")
+                i += 2
+                Exit While
             ElseIf nx.IsOp(".") Then
-                p.Add("") : i += 1
+                p.Add("")
+                i += 1
             Else
                 Exit While
             End If
@@ -354,7 +353,6 @@ Public Class TSql
         While l.Count > 1 AndAlso DbNames.Contains(l(0))
             l.RemoveAt(0)
         End While
-        If l.Count = 2 AndAlso l(0).Equals("sys", StringComparison.OrdinalIgnoreCase) Then l = New List(Of String)({"sys_" & l(1).ToLowerInvariant()})
         Dim o As New List(Of String)
         For Each s As String In l
             o.Add(If(s = "*", "*", QI(s)))
@@ -380,12 +378,18 @@ Public Class TSql
 
     Private Shared Function SpecHint(ByVal ts As TypeSp) As String
         Select Case ts.Name
-            Case "decimal", "numeric", "dec" : Return "dec:" & Math.Max(ts.S, 0)
-            Case "money", "smallmoney" : Return "dec:4"
-            Case "float", "real" : Return "float"
-            Case "int", "bigint", "smallint", "tinyint", "bit" : Return "int"
-            Case "datetime", "smalldatetime", "date", "datetime2" : Return "dt"
-            Case "varchar", "nvarchar", "char", "nchar", "text", "ntext", "sysname" : Return "str"
+            Case "decimal", "numeric", "dec"
+                Return "dec:" & Math.Max(ts.S, 0)
+            Case "money", "smallmoney"
+                Return "dec:4"
+            Case "float", "real"
+                Return "float"
+            Case "int", "bigint", "smallint", "tinyint", "bit"
+                Return "int"
+            Case "datetime", "smalldatetime", "date", "datetime2"
+                Return "dt"
+            Case "varchar", "nvarchar", "char", "nchar", "text", "ntext", "sysname"
+                Return "str"
         End Select
         Return ""
     End Function
@@ -420,7 +424,7 @@ Public Class TSql
                     Next
                 Case "convert"
                     If ar.Count > 0 Then Return SpecHint(TypeSpec(g, ar(0)(0), ar(0)(1)))
-                Case "sum", "min", "max", "isnull", "coalesce", "abs", "round", "floor", "ceiling"
+                Case "sum", "max", "isnull"
                     If ar.Count > 0 Then Return TypeHint(g, ar(0)(0), ar(0)(1))
                 Case "avg"
                     If ar.Count > 0 Then
@@ -428,8 +432,10 @@ Public Class TSql
                         If h.StartsWith("dec:") Then Return "dec:" & Math.Max(6, CInt(h.Substring(4)))
                         Return h
                     End If
-                Case "getdate", "dateadd", "sysdatetime", "getutcdate" : Return "dt"
-                Case "count", "datediff", "datepart", "year", "month", "day", "len", "charindex" : Return "int"
+                Case "getdate"
+                    Return "dt"
+                Case "count"
+                    Return "int"
             End Select
             Return ""
         End If
@@ -526,8 +532,10 @@ Public Class TSql
 
     Private Shared Function TokSql(ByVal x As Tok) As String
         Select Case x.Kind
-            Case Tok.WORD : Return x.Text.ToUpperInvariant()
-            Case Tok.STR : Return Q(x.Text)
+            Case Tok.WORD
+                Return x.Text.ToUpperInvariant()
+            Case Tok.STR
+                Return Q(x.Text)
             Case Tok.OP
                 If x.Text = "!<" Then Return ">="
                 If x.Text = "!>" Then Return "<="
@@ -597,8 +605,10 @@ Public Class TSql
                     i += 2
                     Return TFunc(x.Text, t(i - 1).Items)
                 End If
-                If x.Isw("NULL") Then i += 1 : Return "NULL"
-                If x.Isw("CURRENT_TIMESTAMP") Then i += 1 : Return GetDateSql
+                If x.Isw("NULL") Then
+                    i += 1
+                    Return "NULL"
+                End If
                 Return ChainSql(ReadChain(t, i, b))
         End Select
         i += 1
@@ -632,16 +642,6 @@ Public Class TSql
     End Function
 
     Private Function VarSql(ByVal name As String) As String
-        If name.StartsWith("@@") Then
-            Select Case name.ToUpperInvariant()
-                Case "@@ROWCOUNT" : Return LastRowCount.ToString(Inv)
-                Case "@@IDENTITY" : Return "last_insert_rowid()"
-                Case "@@ERROR", "@@TRANCOUNT" : Return "0"
-                Case "@@SPID" : Return "1"
-                Case "@@VERSION" : Return Q("Microsoft SQL Server stand-in (SQLite " & "engine)")
-                Case "@@SERVERNAME" : Return Q("localhost")
-            End Select
-        End If
         If Vars.ContainsKey(name) Then Return Lit(Vars(name))
         Throw New Exception("Must declare the scalar variable """ & name & """.")
     End Function
@@ -651,25 +651,15 @@ Public Class TSql
         Dim ar As List(Of Integer()) = SplitTop(args, 0, args.Count, ",")
         Dim A As Func(Of Integer, String) = Function(k As Integer) If(k < ar.Count, TExpr(args, ar(k)(0), ar(k)(1)), "NULL")
         Dim all As String = TExpr(args, 0, args.Count)
-        Dim unitQ As String = If(ar.Count > 0 AndAlso ar(0)(1) > ar(0)(0), Q(args(ar(0)(0)).Text), "''")
         Select Case ln
-            Case "isnull" : Return "ifnull(" & A(0) & ", " & A(1) & ")"
-            Case "getdate", "sysdatetime", "current_timestamp" : Return GetDateSql
-            Case "getutcdate", "sysutcdatetime" : Return "strftime('%Y-%m-%d %H:%M:%f','now')"
-            Case "newid" : Return "tsql('newid')"
-            Case "len" : Return "length(rtrim(" & A(0) & ", ' '))"
-            Case "datalength" : Return "length(" & A(0) & ")"
-            Case "left" : Return "substr(" & A(0) & ", 1, " & A(1) & ")"
-            Case "right" : Return "tsql('right', " & A(0) & ", " & A(1) & ")"
-            Case "substring" : Return "substr(" & A(0) & ", " & A(1) & ", " & A(2) & ")"
-            Case "charindex" : Return "tsql('charindex', " & all & ")"
-            Case "isnumeric" : Return "tsql('isnumeric', " & A(0) & ")"
-            Case "floor", "ceiling", "power" : Return "tsql('" & ln & "', " & all & ")"
-            Case "space" : Return "substr(printf('%1000s', ''), 1, " & A(0) & ")"
-            Case "year", "month", "day" : Return "tsql('datepart', '" & ln & "', " & A(0) & ")"
-            Case "datepart", "datename" : Return "tsql('datepart', " & unitQ & ", " & A(1) & ")"
-            Case "datediff" : Return "tsql('datediff', " & unitQ & ", " & A(1) & ", " & A(2) & ")"
-            Case "dateadd" : Return "tsql('dateadd', " & unitQ & ", " & A(1) & ", " & A(2) & ")"
+            Case "isnull"
+                Return "ifnull(" & A(0) & ", " & A(1) & ")"
+            Case "getdate"
+                Return GetDateSql
+            Case "newid"
+                Return "tsql('newid')"
+            Case "right"
+                Return "tsql('right', " & A(0) & ", " & A(1) & ")"
             Case "cast"
                 For k As Integer = args.Count - 1 To 1 Step -1
                     If args(k).Isw("AS") Then Return CastSql(TExpr(args, 0, k), TypeSpec(args, k + 1, args.Count), TypeHint(args, 0, k), -1)
@@ -680,34 +670,29 @@ Public Class TSql
                 Dim style As Integer = -1
                 If ar.Count > 2 Then Integer.TryParse(args(ar(2)(0)).Text, style)
                 Return CastSql(A(1), TypeSpec(args, ar(0)(0), ar(0)(1)), TypeHint(args, ar(1)(0), ar(1)(1)), style)
-            Case "object_id"
-                If ar.Count > 0 AndAlso ar(0)(1) - ar(0)(0) = 1 AndAlso args(ar(0)(0)).Kind = Tok.STR Then
-                    Dim parts As String() = args(ar(0)(0)).Text.Replace("[", "").Replace("]", "").Split("."c)
-                    Dim nm As String = parts(parts.Length - 1)
-                    If nm.StartsWith("#") Then Return "(SELECT rowid FROM sqlite_temp_master WHERE name = " & Q(nm) & " AND type IN ('table','view'))"
-                    Return "(SELECT id FROM sysobjects WHERE name = " & Q(nm) & ")"
-                End If
-                Return "(SELECT id FROM sysobjects WHERE name = " & A(0) & ")"
-            Case "db_name" : Return "'HZstore'"
-            Case "user_name", "suser_sname", "suser_name", "host_name", "app_name" : Return "'dbo'"
-            Case "scope_identity", "ident_current" : Return "last_insert_rowid()"
-            Case "count_big" : Return "count(" & all & ")"
         End Select
         Return ln & "(" & all & ")"
     End Function
 
     Private Function CastSql(ByVal x As String, ByVal ts As TypeSp, ByVal inner As String, ByVal style As Integer) As String
         Select Case ts.Name
-            Case "float", "real", "double" : Return "CAST(" & x & " AS REAL)"
-            Case "int", "bigint", "smallint", "tinyint", "bit" : Return "CAST(" & x & " AS INTEGER)"
-            Case "decimal", "numeric", "dec" : Return "tsql('dec', " & x & ", " & Math.Max(ts.S, 0) & ")"
-            Case "money", "smallmoney" : Return "tsql('dec', " & x & ", 4, 1)"
+            Case "float", "real", "double"
+                Return "CAST(" & x & " AS REAL)"
+            Case "int", "bigint", "smallint", "tinyint", "bit"
+                Return "CAST(" & x & " AS INTEGER)"
+            Case "decimal", "numeric", "dec"
+                Return "tsql('dec', " & x & ", " & Math.Max(ts.S, 0) & ")"
+            Case "money", "smallmoney"
+                Return "tsql('dec', " & x & ", 4, 1)"
             Case "varchar", "nvarchar", "char", "nchar", "text", "ntext", "sysname", "xml"
                 Dim sc As Integer = If(inner.StartsWith("dec:"), CInt(inner.Substring(4)), -1)
                 Return "tsql('str', " & x & ", " & If(ts.P < 0, 30, ts.P) & ", " & sc & ", " & style & ")"
-            Case "datetime", "smalldatetime", "datetime2", "datetimeoffset" : Return "tsql('dt', " & x & ")"
-            Case "date" : Return "tsql('dt', " & x & ", 1)"
-            Case "varbinary", "binary", "image" : Return "CAST(" & x & " AS BLOB)"
+            Case "datetime", "smalldatetime", "datetime2", "datetimeoffset"
+                Return "tsql('dt', " & x & ")"
+            Case "date"
+                Return "tsql('dt', " & x & ", 1)"
+            Case "varbinary", "binary", "image"
+                Return "CAST(" & x & " AS BLOB)"
         End Select
         Return x
     End Function
@@ -726,8 +711,13 @@ Public Class TSql
             Dim x As Tok = t(i)
             If x.Isw("UNION") OrElse x.Isw("EXCEPT") OrElse x.Isw("INTERSECT") Then
                 Dim c As String = x.Text.ToUpperInvariant()
-                If i + 1 < t.Count AndAlso t(i + 1).Isw("ALL") Then c &= " ALL" : i += 1
-                branches.Add(cur) : conns.Add(c) : cur = New List(Of Tok)
+                If i + 1 < t.Count AndAlso t(i + 1).Isw("ALL") Then
+                    c &= " ALL"
+                    i += 1
+                End If
+                branches.Add(cur)
+                conns.Add(c)
+                cur = New List(Of Tok)
             Else
                 cur.Add(x)
             End If
@@ -739,7 +729,10 @@ Public Class TSql
         Dim ordEnd As Integer = If(cmp < 0, last.Count, cmp)
         Dim ord As Integer = -1
         For k As Integer = 0 To ordEnd - 2
-            If last(k).Isw("ORDER") AndAlso last(k + 1).Isw("BY") Then ord = k : Exit For
+            If last(k).Isw("ORDER") AndAlso last(k + 1).Isw("BY") Then
+                ord = k
+                Exit For
+            End If
         Next
         Dim orderToks As List(Of Tok) = If(ord >= 0, last.GetRange(ord + 2, ordEnd - ord - 2), Nothing)
         Dim compToks As List(Of Tok) = If(cmp >= 0, last.GetRange(cmp + 1, last.Count - cmp - 1), Nothing)
@@ -753,7 +746,10 @@ Public Class TSql
                 s = "SELECT * FROM (" & s & " LIMIT " & lim & ")"
                 lim = Nothing
             End If
-            If b = 0 Then limit = lim : fromSql = fr
+            If b = 0 Then
+                limit = lim
+                fromSql = fr
+            End If
             If b > 0 Then sb.Append(" ").Append(conns(b - 1)).Append(" ")
             sb.Append(s)
         Next
@@ -779,13 +775,19 @@ Public Class TSql
         If Not t(0).Isw("SELECT") Then Throw New Exception("Incorrect syntax near '" & t(0).Text & "'.")
         Dim n As Integer = t.Count, i As Integer = 1
         Dim sb As New StringBuilder("SELECT ")
-        If i < n AndAlso t(i).Isw("DISTINCT") Then sb.Append("DISTINCT ") : i += 1
+        If i < n AndAlso t(i).Isw("DISTINCT") Then
+            sb.Append("DISTINCT ")
+            i += 1
+        End If
         If i < n AndAlso t(i).Isw("ALL") Then i += 1
         If i + 1 < n AndAlso t(i).Isw("TOP") Then
             Dim lt As Tok = t(i + 1)
             limit = If(lt.Kind = Tok.PAREN, TExpr(lt.Items, 0, lt.Items.Count), TExpr(t, i + 1, i + 2))
             i += 2
-            If i < n AndAlso t(i).Isw("PERCENT") Then limit = Nothing : i += 1
+            If i < n AndAlso t(i).Isw("PERCENT") Then
+                limit = Nothing
+                i += 1
+            End If
             If i + 1 < n AndAlso t(i).Isw("WITH") AndAlso t(i + 1).Isw("TIES") Then i += 2
         End If
         Dim e As Integer = i
@@ -795,14 +797,11 @@ Public Class TSql
         Dim outs As New List(Of String)
         Dim k As Integer = 0
         For Each r As Integer() In SplitTop(t, i, e, ",")
-            Dim s As Integer = r(0), en As Integer = r(1), name As String = "", star As Boolean = False, var As String = Nothing
-            ParseItem(t, s, en, name, star, var)
+            Dim s As Integer = r(0), en As Integer = r(1), name As String = "", star As Boolean = False
+            ParseItem(t, s, en, name, star)
             If en <= s Then Throw New Exception("Incorrect syntax near ','.")
             Dim x As String = TExpr(t, s, en)
-            If var IsNot Nothing Then
-                info.AssignVars.Add(var)
-                outs.Add(x & " AS " & QI("__v" & (info.AssignVars.Count - 1)))
-            ElseIf star Then
+            If star Then
                 outs.Add(x)
             ElseIf internal Then
                 outs.Add(x & " AS " & QI("__c" & k))
@@ -830,10 +829,10 @@ Public Class TSql
     End Function
 
     ' A select item: alias = expr, expr [AS] alias, or a plain expression (a column keeps its name, anything else has none).
-    Private Shared Sub ParseItem(ByVal t As List(Of Tok), ByRef s As Integer, ByRef e As Integer, ByRef name As String, ByRef star As Boolean, ByRef var As String)
+    Private Shared Sub ParseItem(ByVal t As List(Of Tok), ByRef s As Integer, ByRef e As Integer, ByRef name As String, ByRef star As Boolean)
         Dim len As Integer = e - s
-        If len >= 3 AndAlso t(s + 1).IsOp("=") AndAlso (t(s).IsName OrElse t(s).Kind = Tok.STR OrElse t(s).Kind = Tok.VAR) Then
-            If t(s).Kind = Tok.VAR Then var = t(s).Text Else name = t(s).Text
+        If len >= 3 AndAlso t(s + 1).IsOp("=") AndAlso (t(s).IsName OrElse t(s).Kind = Tok.STR) Then
+            name = t(s).Text
             s += 2
             Return
         End If
@@ -847,7 +846,10 @@ Public Class TSql
             e -= 1
             Return
         End If
-        If len = 1 AndAlso t(s).IsOp("*") Then star = True : Return
+        If len = 1 AndAlso t(s).IsOp("*") Then
+            star = True
+            Return
+        End If
         If len Mod 2 = 0 Then Return
         For j As Integer = s To e - 1
             If (j - s) Mod 2 = 1 Then
@@ -861,8 +863,10 @@ Public Class TSql
 
     Private Shared Function EndsOperand(ByVal x As Tok) As Boolean
         Select Case x.Kind
-            Case Tok.NUM, Tok.STR, Tok.QID, Tok.VAR, Tok.PAREN, Tok.CASEG : Return True
-            Case Tok.WORD : Return x.IsName OrElse x.Isw("NULL")
+            Case Tok.NUM, Tok.STR, Tok.QID, Tok.VAR, Tok.PAREN, Tok.CASEG
+                Return True
+            Case Tok.WORD
+                Return x.IsName OrElse x.Isw("NULL")
         End Select
         Return False
     End Function
@@ -880,7 +884,9 @@ Public Class TSql
             If top AndAlso b - a = 1 AndAlso t(a).IsName Then
                 For k As Integer = 0 To info.Names.Count - 1
                     If Not info.IsStar(k) AndAlso String.Equals(info.Names(k), t(a).Text, StringComparison.OrdinalIgnoreCase) Then
-                        o.Add(QI("__c" & k) & dir) : done = True : Exit For
+                        o.Add(QI("__c" & k) & dir)
+                        done = True
+                        Exit For
                     End If
                 Next
             End If
@@ -943,7 +949,10 @@ Public Class TSql
         For Each r As Integer() In SplitTop(t, i, e, ",")
             Dim eq As Integer = -1
             For k As Integer = r(0) To r(1) - 1
-                If t(k).IsOp("=") Then eq = k : Exit For
+                If t(k).IsOp("=") Then
+                    eq = k
+                    Exit For
+                End If
             Next
             If eq < 0 OrElse t(r(0)).Kind = Tok.VAR Then Throw New Exception("Incorrect syntax near 'SET'.")
             Dim j As Integer = r(0)
@@ -966,17 +975,27 @@ Public Class TSql
     Public Shared Sub MapType(ByVal ts As TypeSp, ByRef decl As String, ByRef coll As String)
         coll = ""
         Select Case If(ts Is Nothing, "", ts.Name)
-            Case "int", "bigint", "smallint", "tinyint" : decl = "TSQL_INT"
-            Case "bit" : decl = "TSQL_BIT_INT"
-            Case "decimal", "numeric", "dec" : decl = "TSQL_DECIMAL_REAL(" & If(ts.P > 0, ts.P, 18) & "," & Math.Max(ts.S, 0) & ")"
-            Case "money", "smallmoney" : decl = "TSQL_MONEY_REAL"
-            Case "float", "real" : decl = "TSQL_FLOAT"
+            Case "int", "bigint", "smallint", "tinyint"
+                decl = "TSQL_INT"
+            Case "bit"
+                decl = "TSQL_BIT_INT"
+            Case "decimal", "numeric", "dec"
+                decl = "TSQL_DECIMAL_REAL(" & If(ts.P > 0, ts.P, 18) & "," & Math.Max(ts.S, 0) & ")"
+            Case "money", "smallmoney"
+                decl = "TSQL_MONEY_REAL"
+            Case "float", "real"
+                decl = "TSQL_FLOAT"
             Case "datetime", "smalldatetime", "date", "datetime2", "datetimeoffset"
-                decl = "TSQL_DATETIME_TEXT" : coll = "TSQLDT"
-            Case "image", "varbinary", "binary", "timestamp", "rowversion" : decl = "TSQL_IMAGE_BLOB"
-            Case "uniqueidentifier" : decl = "TSQL_GUID_TEXT" : coll = "TSQLCI"
+                decl = "TSQL_DATETIME_TEXT"
+                coll = "TSQLDT"
+            Case "image", "varbinary", "binary", "timestamp", "rowversion"
+                decl = "TSQL_IMAGE_BLOB"
+            Case "uniqueidentifier"
+                decl = "TSQL_GUID_TEXT"
+                coll = "TSQLCI"
             Case Else
-                decl = "TSQL_VARCHAR" & If(ts IsNot Nothing AndAlso ts.P > 0, "(" & ts.P & ")", "") : coll = "TSQLCI"
+                decl = "TSQL_VARCHAR" & If(ts IsNot Nothing AndAlso ts.P > 0, "(" & ts.P & ")", "")
+                coll = "TSQLCI"
         End Select
     End Sub
 
@@ -1052,7 +1071,8 @@ Public Class TSql
                             j += 1
                         End If
                     ElseIf x.Isw("NOT") Then
-                        notNull = True : j += 2
+                        notNull = True
+                        j += 2
                     ElseIf x.Isw("DEFAULT") Then
                         Dim ds As Integer = j + 1
                         j = ds
@@ -1063,9 +1083,11 @@ Public Class TSql
                     ElseIf x.Isw("COLLATE") OrElse x.Isw("CONSTRAINT") Then
                         j += 2
                     ElseIf x.Isw("PRIMARY") Then
-                        colPk = True : j += 2
+                        colPk = True
+                        j += 2
                     ElseIf x.Isw("UNIQUE") Then
-                        colUq = True : j += 1
+                        colUq = True
+                        j += 1
                     ElseIf x.Isw("CHECK") AndAlso j + 1 < b Then
                         checks.Add("CHECK (" & TExpr(g(j + 1).Items, 0, g(j + 1).Items.Count) & ")")
                         j += 2
@@ -1104,21 +1126,6 @@ Public Class TSql
         cols.AddRange(checks)
         o.Sql = "CREATE " & If(o.Temp, "TEMP ", "") & "TABLE " & QI(o.Name) & " (" & String.Join(", ", cols) & ")"
         Return o
-    End Function
-
-    ' CREATE [UNIQUE] [CLUSTERED|NONCLUSTERED] INDEX name ON table (cols)
-    Public Function TCreateIndex(ByVal t As List(Of Tok), ByVal i As Integer) As String
-        Dim uq As Boolean = False
-        While i < t.Count AndAlso Not t(i).Isw("INDEX")
-            If t(i).Isw("UNIQUE") Then uq = True
-            i += 1
-        End While
-        i += 1
-        If i + 1 >= t.Count Then Throw New Exception("Incorrect syntax near 'INDEX'.")
-        Dim iname As String = t(i).Text
-        i += 2
-        Dim tbl As String = StripName(ReadChain(t, i, t.Count))
-        Return "CREATE " & If(uq, "UNIQUE ", "") & "INDEX IF NOT EXISTS " & QI(tbl & "_" & iname) & " ON " & QI(tbl) & " (" & JoinQ(ParenNames(t, i, t.Count)) & ")"
     End Function
 #End Region
 End Class

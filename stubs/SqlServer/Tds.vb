@@ -17,15 +17,13 @@ Public Class TdsConnection
     Private ReadOnly client As TcpClient
     Private ReadOnly net As NetworkStream
     Private ReadOnly db As Engine
-    Private ReadOnly engineLock As Object
     Private ReadOnly spid As Integer
     Private packetSize As Integer = 4096
 
-    Public Sub New(ByVal client As TcpClient, ByVal db As Engine, ByVal engineLock As Object, ByVal spid As Integer)
+    Public Sub New(ByVal client As TcpClient, ByVal db As Engine, ByVal spid As Integer)
         Me.client = client
         Me.net = client.GetStream()
         Me.db = db
-        Me.engineLock = engineLock
         Me.spid = spid
     End Sub
 
@@ -36,10 +34,14 @@ Public Class TdsConnection
             Dim payload() As Byte = Nothing
             Do While ReadMessage(type, payload)
                 Select Case type
-                    Case &H12 : Prelogin()
-                    Case &H10 : Login(payload)
-                    Case &H1 : Batch(payload)
-                    Case &H3 : Rpc(payload)
+                    Case &H12
+                        Prelogin()
+                    Case &H10
+                        Login(payload)
+                    Case &H1
+                        Batch(payload)
+                    Case &H3
+                        Rpc(payload)
                     Case &H6 ' attention: the request already ran to its end, so just acknowledge it
                         Dim w As New TokenWriter()
                         WriteDone(w, &HFD, &H20, 0, 0)
@@ -126,8 +128,10 @@ Public Class TdsConnection
         Dim ids() As Integer = {0, 1, 2, 4}
         For i As Integer = 0 To 3
             w.U8(ids(i))
-            w.U8(offset >> 8) : w.U8(offset)
-            w.U8(options(i).Length >> 8) : w.U8(options(i).Length)
+            w.U8(offset >> 8)
+            w.U8(offset)
+            w.U8(options(i).Length >> 8)
+            w.U8(options(i).Length)
             offset += options(i).Length
         Next
         w.U8(&HFF)
@@ -153,19 +157,32 @@ Public Class TdsConnection
 
         Dim w As New TokenWriter()
         Dim b As New TokenWriter()
-        b.U8(1) : b.BVarChar(database) : b.BVarChar("master")
+        b.U8(1)
+        b.BVarChar(database)
+        b.BVarChar("master")
         w.Token(&HE3, b)
         b = New TokenWriter()
-        b.U8(7) : b.U8(5) : b.Bytes(Collation) : b.U8(0)
+        b.U8(7)
+        b.U8(5)
+        b.Bytes(Collation)
+        b.U8(0)
         w.Token(&HE3, b)
         b = New TokenWriter()
-        b.U8(4) : b.BVarChar(newSize.ToString(CultureInfo.InvariantCulture)) : b.BVarChar(packetSize.ToString(CultureInfo.InvariantCulture))
+        b.U8(4)
+        b.BVarChar(newSize.ToString(CultureInfo.InvariantCulture))
+        b.BVarChar(packetSize.ToString(CultureInfo.InvariantCulture))
         w.Token(&HE3, b)
         b = New TokenWriter()
         b.U8(1)
-        b.U8(CInt(version >> 24)) : b.U8(CInt((version >> 16) And 255UI)) : b.U8(CInt((version >> 8) And 255UI)) : b.U8(CInt(version And 255UI))
+        b.U8(CInt(version >> 24))
+        b.U8(CInt((version >> 16) And 255UI))
+        b.U8(CInt((version >> 8) And 255UI))
+        b.U8(CInt(version And 255UI))
         b.BVarChar("Microsoft SQL Server")
-        b.U8(11) : b.U8(0) : b.U8(&HB) : b.U8(&HB8)
+        b.U8(11)
+        b.U8(0)
+        b.U8(&HB)
+        b.U8(&HB8)
         w.Token(&HAD, b)
         WriteDone(w, &HFD, 0, 0, 0)
         Send(w.ToArray())
@@ -234,9 +251,7 @@ Public Class TdsConnection
         Dim results As List(Of StatementResult) = Nothing
         Dim errorText As String = Nothing
         Try
-            SyncLock engineLock
-                results = db.Run(sql, params)
-            End SyncLock
+            results = db.Run(sql, params)
         Catch ex As EngineException
             results = ex.Results
             errorText = ex.Message
@@ -260,7 +275,8 @@ Public Class TdsConnection
             status = 2
         End If
         If inProc Then
-            w.U8(&H79) : w.I32(If(errorText Is Nothing, 0, 1))
+            w.U8(&H79)
+            w.I32(If(errorText Is Nothing, 0, 1))
             WriteDone(w, &HFE, status, 0, 0)
         ElseIf errorText IsNot Nothing OrElse results.Count = 0 Then
             WriteDone(w, &HFD, status, 0, 0)
@@ -270,68 +286,31 @@ Public Class TdsConnection
 
     ' ---------------------------------------------------------------- parameter values
 
-    ' Reads a parameter's TYPE_INFO and value. NULL comes back as Nothing; integers and bits as Long.
+    ' Reads a parameter's TYPE_INFO and value, of the types Mono's SqlClient sends for the values the
+    ' tests hand in. NULL comes back as Nothing; integers and bits as Long.
     Private Shared Function ReadValue(ByVal r As PayloadReader) As Object
         Dim type As Integer = r.U8()
         Select Case type
-            Case &H1F : Return Nothing                     ' NULLTYPE
-            Case &H30, &H32 : Return CLng(r.U8())          ' INT1, BIT
-            Case &H34 : Return CLng(r.I16())               ' INT2
-            Case &H38 : Return CLng(r.I32())               ' INT4
-            Case &H7F : Return r.I64()                     ' INT8
-            Case &H3B : Return CDbl(r.F32())               ' FLT4
-            Case &H3E : Return r.F64()                     ' FLT8
-            Case &H3A : Return ReadDateTime(r, 4)          ' DATETIM4
-            Case &H3D : Return ReadDateTime(r, 8)          ' DATETIME
-            Case &H7A : Return ReadMoney(r, 4)             ' MONEY4
-            Case &H3C : Return ReadMoney(r, 8)             ' MONEY
-            Case &H26, &H68, &H6D, &H6E, &H6F, &H24        ' INTN, BITN, FLTN, MONEYN, DATETIMN, GUID
+            Case &H26, &H68                                ' INTN, BITN
                 r.U8() ' max length
                 Dim n As Integer = r.U8()
                 If n = 0 Then Return Nothing
-                Select Case type
-                    Case &H26
-                        If n = 1 Then Return CLng(r.U8())
-                        If n = 2 Then Return CLng(r.I16())
-                        If n = 4 Then Return CLng(r.I32())
-                        Return r.I64()
-                    Case &H68 : Return If(r.U8() <> 0, 1L, 0L)
-                    Case &H6D : Return If(n = 4, CDbl(r.F32()), r.F64())
-                    Case &H6E : Return ReadMoney(r, n)
-                    Case &H6F : Return ReadDateTime(r, n)
-                    Case Else : Return New Guid(r.Bytes(16)).ToString().ToUpperInvariant()
-                End Select
+                If type = &H68 Then Return If(r.U8() <> 0, 1L, 0L)
+                If n = 1 Then Return CLng(r.U8())
+                If n = 2 Then Return CLng(r.I16())
+                If n = 4 Then Return CLng(r.I32())
+                Return r.I64()
             Case &H6A, &H6C                                ' DECIMALN, NUMERICN
-                r.U8() : r.U8() ' max length, precision
+                r.U8() ' max length
+                r.U8() ' precision
                 Dim scale As Integer = r.U8()
                 Dim n As Integer = r.U8()
                 If n = 0 Then Return Nothing
                 Dim positive As Boolean = r.U8() = 1
                 Return ToDecimal(r.Bytes(n - 1), scale, positive)
-            Case &H28                                      ' DATEN
-                If r.U8() = 0 Then Return Nothing
-                Return New Date(1, 1, 1).AddDays(r.U24())
-            Case &H29, &H2A, &H2B                          ' TIMEN, DATETIME2N, DATETIMEOFFSETN
-                Dim scale As Integer = r.U8()
-                If r.U8() = 0 Then Return Nothing
-                Dim timeLength As Integer = If(scale <= 2, 3, If(scale <= 4, 4, 5))
-                Dim units As Long = 0
-                For i As Integer = 0 To timeLength - 1
-                    units = units Or (CLng(r.U8()) << (8 * i))
-                Next
-                Dim ticks As Long = units * CLng(Math.Pow(10, 7 - scale))
-                If type = &H29 Then Return New TimeSpan(ticks).ToString()
-                Dim d As Date = New Date(1, 1, 1).AddDays(r.U24()).AddTicks(ticks)
-                If type = &H2B Then d = d.AddMinutes(r.I16())
-                Return d
-            Case &HA5, &HAD, &HA7, &HAF, &HE7, &HEF        ' BIGVARBINARY, BIGBINARY, BIGVARCHAR, BIGCHAR, NVARCHAR, NCHAR
+            Case &HA5, &HE7                                ' BIGVARBINARY, NVARCHAR
                 Dim max As Integer = r.U16()
-                Dim enc As Encoding = Nothing
-                If type = &HA7 OrElse type = &HAF Then enc = CodePage(r.Bytes(5))
-                If type = &HE7 OrElse type = &HEF Then
-                    r.Bytes(5)
-                    enc = Encoding.Unicode
-                End If
+                If type = &HE7 Then r.Bytes(5) ' collation
                 Dim data() As Byte
                 If max = &HFFFF Then
                     data = r.Plp()
@@ -339,41 +318,11 @@ Public Class TdsConnection
                     Dim n As Integer = r.U16()
                     data = If(n = &HFFFF, Nothing, r.Bytes(n))
                 End If
-                If data Is Nothing OrElse enc Is Nothing Then Return data
-                Return enc.GetString(data)
-            Case &H22, &H23, &H63                          ' IMAGE, TEXT, NTEXT
-                r.I32() ' max length
-                Dim enc As Encoding = Nothing
-                If type = &H23 Then enc = CodePage(r.Bytes(5))
-                If type = &H63 Then
-                    r.Bytes(5)
-                    enc = Encoding.Unicode
-                End If
-                Dim n As Integer = r.I32()
-                If n < 0 Then Return Nothing
-                Dim data() As Byte = r.Bytes(n)
-                If enc Is Nothing Then Return data
-                Return enc.GetString(data)
+                If data Is Nothing OrElse type = &HA5 Then Return data
+                Return Encoding.Unicode.GetString(data)
             Case Else
                 Throw New NotSupportedException("Parameter type 0x" & Hex(type) & " is not supported.")
         End Select
-    End Function
-
-    Private Shared Function ReadMoney(ByVal r As PayloadReader, ByVal n As Integer) As Decimal
-        If n = 4 Then Return r.I32() / 10000D
-        Dim high As Long = r.I32()
-        Dim low As Long = r.U32()
-        Return ((high << 32) Or low) / 10000D
-    End Function
-
-    Private Shared Function ReadDateTime(ByVal r As PayloadReader, ByVal n As Integer) As Date
-        If n = 4 Then
-            Dim days4 As Integer = r.U16()
-            Return New Date(1900, 1, 1).AddDays(days4).AddMinutes(r.U16())
-        End If
-        Dim days As Integer = r.I32()
-        Dim ticks As Long = r.U32() ' 1/300 second
-        Return New Date(1900, 1, 1).AddDays(days).AddMilliseconds(Math.Floor(ticks * 1000.0 / 300 + 0.5))
     End Function
 
     ' A DECIMALN magnitude (little-endian, up to 16 bytes) with its scale.
@@ -391,29 +340,27 @@ Public Class TdsConnection
         Return If(positive, value, -value)
     End Function
 
-    ' The code page of a 5-byte collation (from its LCID); Latin-1 when Mono doesn't know it.
-    Private Shared Function CodePage(ByVal collation() As Byte) As Encoding
-        Dim lcid As Integer = collation(0) Or (CInt(collation(1)) << 8) Or ((CInt(collation(2)) And &HF) << 16)
-        Try
-            Return Encoding.GetEncoding(CultureInfo.GetCultureInfo(lcid).TextInfo.ANSICodePage)
-        Catch ex As Exception
-            Return Encoding.GetEncoding(28591)
-        End Try
-    End Function
-
     ' ---------------------------------------------------------------- results
 
     Private Shared Sub WriteDone(ByVal w As TokenWriter, ByVal token As Integer, ByVal status As Integer, ByVal curCmd As Integer, ByVal count As Long)
-        w.U8(token) : w.U16(status) : w.U16(curCmd) : w.I64(count)
+        w.U8(token)
+        w.U16(status)
+        w.U16(curCmd)
+        w.I64(count)
     End Sub
 
     Private Shared Sub WriteError(ByVal w As TokenWriter, ByVal message As String)
         If message Is Nothing Then message = "Error"
         If message.Length > 4000 Then message = message.Substring(0, 4000)
         Dim b As New TokenWriter()
-        b.I32(50000) : b.U8(1) : b.U8(16)
-        b.U16(message.Length) : b.Bytes(Encoding.Unicode.GetBytes(message))
-        b.BVarChar(ServerName) : b.BVarChar("") : b.I32(1)
+        b.I32(50000)
+        b.U8(1)
+        b.U8(16)
+        b.U16(message.Length)
+        b.Bytes(Encoding.Unicode.GetBytes(message))
+        b.BVarChar(ServerName)
+        b.BVarChar("")
+        b.I32(1)
         w.Token(&HAA, b)
     End Sub
 
@@ -421,10 +368,14 @@ Public Class TdsConnection
     Private Shared Sub WriteResult(ByVal w As TokenWriter, ByVal r As StatementResult, ByVal doneToken As Integer, ByVal more As Boolean)
         Dim curCmd As Integer = 0
         Select Case If(r.Command, "").ToUpperInvariant()
-            Case "SELECT" : curCmd = &HC1
-            Case "INSERT" : curCmd = &HC3
-            Case "DELETE" : curCmd = &HC4
-            Case "UPDATE" : curCmd = &HC5
+            Case "SELECT"
+                curCmd = &HC1
+            Case "INSERT"
+                curCmd = &HC3
+            Case "DELETE"
+                curCmd = &HC4
+            Case "UPDATE"
+                curCmd = &HC5
         End Select
         Dim count As Long = r.RowCount
         If r.IsQuery AndAlso r.Columns IsNot Nothing AndAlso r.Columns.Count > 0 Then
@@ -444,17 +395,33 @@ Public Class TdsConnection
         For c As Integer = 0 To n - 1
             kinds(c) = ColumnKind(rows, c, scales(c), big(c))
         Next
-        w.U8(&H81) : w.U16(n)
+        w.U8(&H81)
+        w.U16(n)
         For c As Integer = 0 To n - 1
             w.U32(0)     ' user type
             w.U16(1)     ' flags: nullable
             Select Case kinds(c)
-                Case KInt : w.U8(&H26) : w.U8(8)
-                Case KFloat : w.U8(&H6D) : w.U8(8)
-                Case KDecimal : w.U8(&H6A) : w.U8(17) : w.U8(38) : w.U8(scales(c))
-                Case KDate : w.U8(&H6F) : w.U8(8)
-                Case KBinary : w.U8(&HA5) : w.U16(If(big(c), &HFFFF, 8000))
-                Case Else : w.U8(&HE7) : w.U16(If(big(c), &HFFFF, 8000)) : w.Bytes(Collation)
+                Case KInt
+                    w.U8(&H26)
+                    w.U8(8)
+                Case KFloat
+                    w.U8(&H6D)
+                    w.U8(8)
+                Case KDecimal
+                    w.U8(&H6A)
+                    w.U8(17)
+                    w.U8(38)
+                    w.U8(scales(c))
+                Case KDate
+                    w.U8(&H6F)
+                    w.U8(8)
+                Case KBinary
+                    w.U8(&HA5)
+                    w.U16(If(big(c), &HFFFF, 8000))
+                Case Else
+                    w.U8(&HE7)
+                    w.U16(If(big(c), &HFFFF, 8000))
+                    w.Bytes(Collation)
             End Select
             Dim name As String = If(columns(c), "")
             If name.Length > 128 Then name = name.Substring(0, 128)
@@ -589,7 +556,9 @@ Public Class TdsConnection
         Dim days As Integer = (d.Date - New Date(1900, 1, 1)).Days
         Dim ticks As Long = CLng(Math.Floor(d.TimeOfDay.Ticks * 300.0 / TimeSpan.TicksPerSecond + 0.5))
         If ticks > 25919999 Then ticks = 25919999
-        w.U8(8) : w.I32(days) : w.U32(ticks)
+        w.U8(8)
+        w.I32(days)
+        w.U32(ticks)
     End Sub
 
     Private Shared Function AsText(ByVal v As Object) As String
@@ -619,7 +588,8 @@ Friend Class TokenWriter
     End Sub
 
     Public Sub U16(ByVal v As Integer)
-        U8(v) : U8(v >> 8)
+        U8(v)
+        U8(v >> 8)
     End Sub
 
     Public Sub U32(ByVal v As Long)
@@ -698,29 +668,12 @@ Friend Class PayloadReader
         Return BitConverter.ToInt16(Bytes(2), 0)
     End Function
 
-    Public Function U24() As Integer
-        Dim b() As Byte = Bytes(3)
-        Return b(0) Or (CInt(b(1)) << 8) Or (CInt(b(2)) << 16)
-    End Function
-
     Public Function I32() As Integer
         Return BitConverter.ToInt32(Bytes(4), 0)
     End Function
 
-    Public Function U32() As Long
-        Return BitConverter.ToUInt32(Bytes(4), 0)
-    End Function
-
     Public Function I64() As Long
         Return BitConverter.ToInt64(Bytes(8), 0)
-    End Function
-
-    Public Function F32() As Single
-        Return BitConverter.ToSingle(Bytes(4), 0)
-    End Function
-
-    Public Function F64() As Double
-        Return BitConverter.ToDouble(Bytes(8), 0)
     End Function
 
     Public Function Text(ByVal chars As Integer) As String
