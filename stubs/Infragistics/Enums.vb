@@ -1,7 +1,8 @@
 ' Stand-in for the Infragistics WinForms controls (no registry serves them): the enums that
-' ElviLor's files use. Only the values the library names exist, plus Default where a setting
-' needs an "unset" value. Some values are set by number in GGL.vb (CType(3, ...), CType(5, ...),
-' CType(37, ...)), so those numbers are defined here too.
+' ElviLor's files use. Only the values the library names exist, plus Default where the stand-in
+' reads a setting's unset value (a band or column left at Default follows the grid or band, an
+' unset group box has a plain border). Some values are set by number in GGL.vb (CType(3, ...),
+' CType(5, ...), CType(37, ...)), so those numbers are defined here too.
 
 Namespace Infragistics.Win
 
@@ -12,13 +13,11 @@ Namespace Infragistics.Win
     End Enum
     ''' <summary>Look of column and row-selector headers. Kept only; the DataGridView draws its own.</summary>
     Public Enum HeaderStyle
-        [Default] = 0
         WindowsXPCommand = 1
         WindowsVista = 2
     End Enum
     ''' <summary>Background gradient of an appearance. Kept only.</summary>
     Public Enum GradientStyle
-        [Default] = 0
         ''' <summary>GGL.UDisplayStyle sets this one by number for selected rows.</summary>
         Style37 = 37
     End Enum
@@ -58,39 +57,31 @@ Namespace Infragistics.Win.UltraWinGrid
         UseSummaryPositionColumn = 1
     End Enum
     Public Enum SummaryDisplayAreas
-        [Default] = 0
         BottomFixed = 1
     End Enum
     Public Enum Scrollbars
-        [Default] = 0
         Both = 1
     End Enum
     ''' <summary>Numbers shown in the row selectors. GGL.UDisplayStyle sets 3 (RowIndex) by number.</summary>
     Public Enum RowSelectorNumberStyle
         [Default] = 0
-        None = 1
         VisibleIndex = 2
         RowIndex = 3
     End Enum
     Public Enum RowSelectorHeaderStyle
-        [Default] = 0
         ''' <summary>GGL.UDisplayStyle sets this one by number.</summary>
         Style5 = 5
     End Enum
     Public Enum RowLayoutSizing
-        [Default] = 0
         Both = 1
     End Enum
     Public Enum FixedRowStyle
-        [Default] = 0
         Top = 1
     End Enum
     Public Enum FilterUIType
-        [Default] = 0
         FilterRow = 1
     End Enum
     Public Enum EmptyRowStyle
-        [Default] = 0
         AlignWithDataRows = 1
     End Enum
 

@@ -401,13 +401,7 @@ Namespace Infragistics.Win.UltraWinGrid
             MyBase.New(grid)
         End Sub
         Public Function Add(ByVal key As String, ByVal summaryType As SummaryType, ByVal sourceColumn As UltraGridColumn, ByVal summaryPosition As SummaryPosition) As SummarySettings
-            If sourceColumn Is Nothing Then Throw New ArgumentNullException("sourceColumn")
-            For Each s As SummarySettings In List
-                If String.Equals(s.Key, key, StringComparison.OrdinalIgnoreCase) Then
-                    Throw New ArgumentException("A summary with key '" & key & "' already exists.", "key")
-                End If
-            Next
-            Dim summary As New SummarySettings(Me, key, summaryType, sourceColumn)
+            Dim summary As New SummarySettings(Me, sourceColumn)
             List.Add(summary)
             If Grid IsNot Nothing Then Grid.RefreshSummaries()
             Return summary
@@ -421,14 +415,10 @@ Namespace Infragistics.Win.UltraWinGrid
     ''' <summary>One summary: the Sum of its source column over the rows in view order.</summary>
     Public Class SummarySettings
         Private ReadOnly _owner As SummarySettingsCollection
-        Friend ReadOnly Key As String
-        Friend ReadOnly SummaryType As SummaryType
         Private ReadOnly _sourceColumn As UltraGridColumn
         Private _displayFormat As String = "{0}"
-        Friend Sub New(ByVal owner As SummarySettingsCollection, ByVal key As String, ByVal summaryType As SummaryType, ByVal sourceColumn As UltraGridColumn)
+        Friend Sub New(ByVal owner As SummarySettingsCollection, ByVal sourceColumn As UltraGridColumn)
             _owner = owner
-            Me.Key = key
-            Me.SummaryType = summaryType
             _sourceColumn = sourceColumn
         End Sub
         Public ReadOnly Property SourceColumn As UltraGridColumn
@@ -448,14 +438,9 @@ Namespace Infragistics.Win.UltraWinGrid
         End Property
         ''' <summary>Kept only.</summary>
         Public Property ToolTipText As String = ""
-        ''' <summary>The total formatted with DisplayFormat (the plain total if the format is bad).</summary>
+        ''' <summary>The total formatted with DisplayFormat.</summary>
         Friend Function Text(ByVal total As Decimal) As String
-            If String.IsNullOrEmpty(_displayFormat) Then Return total.ToString()
-            Try
-                Return String.Format(_displayFormat, total)
-            Catch ex As FormatException
-                Return total.ToString()
-            End Try
+            Return String.Format(_displayFormat, total)
         End Function
     End Class
 

@@ -1,7 +1,7 @@
 ' Stand-in for the Infragistics WinForms controls (no registry serves them): UltraGrid, drawn by
 ' a WinForms DataGridView with a summary line under it. The band-0 columns are made from the
-' bound list's fields as soon as DataSource is set, so they exist also while the grid is on no
-' form; the DataGridView gets its rows once it has a BindingContext (on a form).
+' bound DataTable's columns as soon as DataSource is set, so they exist also while the grid is on
+' no form; the DataGridView gets its rows once it has a BindingContext (on a form).
 Imports System.ComponentModel
 Imports System.Globalization
 
@@ -13,7 +13,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly _footer As New Label
         Private ReadOnly _layout As UltraGridLayout
         Private _dataSource As Object
-        Private _list As IList
+        Private _list As DataView
         Public Sub New()
             _view.Dock = DockStyle.Fill
             _view.AutoGenerateColumns = False
@@ -39,9 +39,8 @@ Namespace Infragistics.Win.UltraWinGrid
             ApplyLayout()
         End Sub
         ''' <summary>
-        ''' The bound DataTable, DataView, DataSet (its first table) or list. Setting it makes band
-        ''' 0's columns anew (dropping the old columns' settings and the summaries); Nothing clears
-        ''' the grid.
+        ''' The bound DataTable. Setting it makes band 0's columns anew (dropping the old columns'
+        ''' settings and the summaries); Nothing clears the grid.
         ''' </summary>
         Public Property DataSource As Object
             Get
@@ -64,59 +63,35 @@ Namespace Infragistics.Win.UltraWinGrid
         Private Sub Bind(ByVal value As Object)
             Dim band As UltraGridBand = _layout.Bands(0)
             CommitEdit()
-            If TypeOf _list Is IBindingList Then RemoveHandler CType(_list, IBindingList).ListChanged, AddressOf OnListChanged
+            If _list IsNot Nothing Then RemoveHandler _list.ListChanged, AddressOf OnListChanged
             _view.DataSource = Nothing
             _view.Columns.Clear()
             band.Columns.List.Clear()
             band.Summaries.List.Clear()
             _dataSource = value
-            _list = ResolveList(value)
-            If _list IsNot Nothing Then
+            _list = Nothing
+            If value IsNot Nothing Then
+                _list = CType(value, DataTable).DefaultView
                 For Each field As PropertyDescriptor In Fields(_list)
-                    band.Columns.List.Add(New UltraGridColumn(Me, field, Caption(_list, field)))
+                    band.Columns.List.Add(New UltraGridColumn(Me, field, _list.Table.Columns(field.Name).Caption))
                 Next
                 For Each column As UltraGridColumn In band.Columns.List
                     _view.Columns.Add(MakeGridColumn(column))
                 Next
-                ' A DataSet shows its first table.
-                If TypeOf value Is DataSet Then _view.DataSource = CType(value, DataSet).Tables(0) Else _view.DataSource = value
-                If TypeOf _list Is IBindingList Then AddHandler CType(_list, IBindingList).ListChanged, AddressOf OnListChanged
+                _view.DataSource = value
+                AddHandler _list.ListChanged, AddressOf OnListChanged
             End If
             ApplyLayout()
             RefreshSummaries()
         End Sub
-        ''' <summary>The list whose items are the rows: a DataTable's DefaultView, a DataSet's first table, or the list itself.</summary>
-        Private Shared Function ResolveList(ByVal value As Object) As IList
-            If value Is Nothing Then Return Nothing
-            If TypeOf value Is DataSet Then
-                Dim ds As DataSet = CType(value, DataSet)
-                If ds.Tables.Count = 0 Then Return Nothing
-                Return ds.Tables(0).DefaultView
-            End If
-            If TypeOf value Is IListSource Then Return CType(value, IListSource).GetList()
-            If TypeOf value Is BindingSource Then Return CType(value, BindingSource).List
-            If TypeOf value Is IList Then Return CType(value, IList)
-            Throw New ArgumentException("DataSource must be a DataTable, DataView, DataSet or list.", "value")
-        End Function
-        Private Shared Function Fields(ByVal list As IList) As List(Of PropertyDescriptor)
+        Private Shared Function Fields(ByVal list As DataView) As List(Of PropertyDescriptor)
             Dim result As New List(Of PropertyDescriptor)
-            Dim props As PropertyDescriptorCollection = Nothing
-            If TypeOf list Is ITypedList Then
-                props = CType(list, ITypedList).GetItemProperties(Nothing)
-            ElseIf list.Count > 0 AndAlso list(0) IsNot Nothing Then
-                props = TypeDescriptor.GetProperties(list(0))
-            End If
-            If props Is Nothing Then Return result
-            For Each pd As PropertyDescriptor In props
+            For Each pd As PropertyDescriptor In CType(list, ITypedList).GetItemProperties(Nothing)
                 ' A DataView also lists its child relations; only its table's columns are fields.
-                If TypeOf list Is DataView AndAlso Not CType(list, DataView).Table.Columns.Contains(pd.Name) Then Continue For
+                If Not list.Table.Columns.Contains(pd.Name) Then Continue For
                 result.Add(pd)
             Next
             Return result
-        End Function
-        Private Shared Function Caption(ByVal list As IList, ByVal field As PropertyDescriptor) As String
-            If TypeOf list Is DataView Then Return CType(list, DataView).Table.Columns(field.Name).Caption
-            Return field.DisplayName
         End Function
         ''' <summary>A DataGridView column of the kind the column's Style asks for.</summary>
         Private Function MakeGridColumn(ByVal column As UltraGridColumn) As DataGridViewColumn
