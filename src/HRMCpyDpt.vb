@@ -11,7 +11,7 @@ Partial Public Class HZHRM
             TreeView.Nodes.Clear()
             For Each row As DataRow In Tablx.Rows
                 Dim node As New TreeNode
-                If row("CPY_dptToptype") = "0" Then
+                If row("CPY_dptToptype").ToString = "0" Then
                     node.Text = row("CPY_dptText")
                     node.Tag = "TopCPY"
                     node.Name = row("CPY_dptName")
@@ -48,7 +48,7 @@ Partial Public Class HZHRM
 
                 Select Case Value
                     Case ""
-                        If row("CPY_dptToptype") = "0" Then
+                        If row("CPY_dptToptype").ToString = "0" Then
                             node.Text = row("CPY_dptText")
                             node.Tag = "TopCPY"
                             node.Name = row("CPY_dptName")
@@ -57,7 +57,7 @@ Partial Public Class HZHRM
                             TreeView.ExpandAll()
                         End If
                     Case Else
-                        If row("CPY_dptToptype") = row("Top_CPY") Then
+                        If row("CPY_dptToptype").ToString = row("Top_CPY") Then
                             node.Text = row("CPY_dptText")
                             node.Tag = "TopCPY"
                             node.Name = row("CPY_dptName")

@@ -85,7 +85,7 @@ Partial Public Class HZStore
 
                 ' Toptype "0" marks a top-level menu. Its children are the rows whose Toptype
                 ' equals this SysGroupName.
-                If row("Toptype") = "0" Then
+                If row("Toptype").ToString = "0" Then
                     Dim Tool As New ToolStripMenuItem
                     Tool.Name = row("SysGroupName")
                     Tool.Text = row("SysGroupText")
@@ -154,7 +154,7 @@ Partial Public Class HZStore
             Dim row As DataRow
             For Each row In Data.Rows
 
-                If row("Toptype") = "0" Then
+                If row("Toptype").ToString = "0" Then
                     Dim Tool As New TreeNode
                     Tool.Name = row("SysGroupName")
                     Tool.Text = row("SysGroupText")

@@ -22,7 +22,7 @@ Partial Public Class HZHRM
             Dim Tablogin As DataTable = dataset(sql).Tables(0)
 
             For Each row As DataRow In Tablogin.Rows
-                If row("Toptype") = "0" Then
+                If row("Toptype").ToString = "0" Then
                     Dim tool As New ToolStripMenuItem
                     tool.Name = row("SysGroupName")
                     tool.Text = row("SysGroupText")
@@ -70,7 +70,7 @@ Partial Public Class HZHRM
             Dim Tablogin As DataTable = dataset(sql).Tables(0)
             TreeView.Nodes.Clear()
             For Each row As DataRow In Tablogin.Rows
-                If row("Toptype") = "0" Then
+                If row("Toptype").ToString = "0" Then
                     Dim tool As New TreeNode
                     tool.Name = row("SysGroupName")
                     tool.Text = row("SysGroupText")

@@ -6,7 +6,7 @@ Imports System.IO
 Public Class NavigationTests
 
     ' The menu tree a form's TabCode/TabHRMCode holds: two top menus, 入库/出库 under 仓库,
-    ' 出库明细 under 出库. Group NV1 has flags for 入库 (enabled) and 出库 (disabled, hidden).
+    ' 出库明细 under 出库, 孤项 under none. Group NV1 has flags for 入库 (enabled) and 出库 (disabled, hidden).
     Private Shared Sub Seed()
         For Each t As String In {"TabCode", "TabHRMCode", "TabTwo", "TabHRMTwo", "TabToolStrip", "TabToolTwo"}
             Db.Exec("DELETE FROM " & t)
@@ -14,8 +14,8 @@ Public Class NavigationTests
         Db.Exec("DELETE FROM TabOne WHERE SysGroupOneID=@p0", "NV1")
         Db.Exec("INSERT INTO TabOne(SysGroupOneID,SysGroupOneName) VALUES(@p0,@p1)", "NV1", "仓管组")
         For Each t As String In {"TabCode", "TabHRMCode"}
-            Dim rows(,) As Object = {{"M1", "仓库", "0", 1}, {"M11", "入库", "M1", 2}, {"M12", "出库", "M1", 3}, {"M121", "出库明细", "M12", 4}, {"M2", "报表", "0", 5}}
-            For i As Integer = 0 To 4
+            Dim rows(,) As Object = {{"M1", "仓库", "0", 1}, {"M11", "入库", "M1", 2}, {"M12", "出库", "M1", 3}, {"M121", "出库明细", "M12", 4}, {"M2", "报表", "0", 5}, {"M3", "孤项", Nothing, 6}}
+            For i As Integer = 0 To 5
                 Db.Exec("INSERT INTO " & t & "(SysGroupName,SysGroupText,Toptype,Sort) VALUES(@p0,@p1,@p2,@p3)", rows(i, 0), rows(i, 1), rows(i, 2), rows(i, 3))
             Next
         Next
@@ -78,7 +78,7 @@ Public Class NavigationTests
 
         ' LogTab and the tree read the TabHRMCode tree (see the report)
         login.LogTab("NV1")
-        Assert.Equal({"仓库|0|0", "入库|1|0", "出库|0|1", "出库明细|0|0", "报表|0|0"},
+        Assert.Equal({"仓库|0|0", "入库|1|0", "出库|0|1", "出库明细|0|0", "报表|0|0", "孤项|0|0"},
                      login.LoginTab.Rows.Cast(Of DataRow).Select(Function(r) r("SysGroupText") & "|" & Convert.ToInt32(r("enable")) & "|" & Convert.ToInt32(r("visible"))).ToArray())
         Dim tree As New TreeView
         tree.Nodes.Add("old")
@@ -193,7 +193,7 @@ Public Class NavigationTests
         Db.Exec("UPDATE TabHRMCode SET SysGroupText=@p0 WHERE SysGroupName='M11'", "入职")
         Dim login As New HZHRM.Login
         login.LogTab("NV1")
-        Assert.Equal({"M1|0|0|0", "M11|M1|1|0", "M12|M1|0|1", "M121|M12|0|0", "M2|0|0|0"},
+        Assert.Equal({"M1|0|0|0", "M11|M1|1|0", "M12|M1|0|1", "M121|M12|0|0", "M2|0|0|0", "M3||0|0"},
                      login.LoginTab.Rows.Cast(Of DataRow).Select(Function(r) r("SysGroupName") & "|" & r("Toptype") & "|" & Convert.ToInt32(r("enable")) & "|" & Convert.ToInt32(r("visible"))).ToArray())
         Dim menu As New MenuStrip
         login.loadMen("NV1", menu)

@@ -186,11 +186,14 @@ Public Class RecordsTests
         Db.Exec(ins, "D1", "生产部", "C1", "C1")
         Db.Exec(ins, "D2", "一车间", "D1", "C1")
         Db.Exec(ins, "C2", "分公司", "0", "0")
+        Db.Exec(ins, "D3", "无上级", Nothing, "C1")
         Dim h As New HZHRM.HRMCpyDpt
         Dim tv As New TreeView
         Quiet(Sub() h.loadCpyDptTree(tv))
         Assert.Equal({"总公司", "总公司/生产部", "总公司/生产部/一车间", "分公司"}, Paths(tv.Nodes))
         Assert.Equal("TopCPY", tv.Nodes(0).Tag)
+        Quiet(Sub() h.loadCpyDptTree(tv, ""))
+        Assert.Equal(4, Paths(tv.Nodes).Count)
         Quiet(Sub() h.loadCpyDptTree(tv, " where Top_CPY='C1'"))
         Assert.Equal({"生产部", "生产部/一车间"}, Paths(tv.Nodes))
         Assert.Equal("D1", tv.SelectedNode.Name)
