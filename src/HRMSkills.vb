@@ -77,7 +77,7 @@ Partial Public Class HZHRM
                     End If
 
                     Topnode.Nodes.Add(Tabstrip)
-                    Me.nodea(Tabstrip, Tab)
+                    Me.nodeaA(Tabstrip, Tab)
                 End If
             Next
             Return Topnode

@@ -205,15 +205,17 @@ Public Class RecordsTests
         Dim g = "insert into TabHRMSkillsGroup (SkillsName,SkillsText,SkillsTopType,Top_Skills) values (@p0,@p1,@p2,@p3)"
         Db.Exec(g, "S1", "焊接", Nothing, "Top_Skills")
         Db.Exec(g, "S2", "电焊", "S1", "S1")
+        Db.Exec(g, "S3", "手工电弧焊", "S2", "S1")
         Db.Exec("insert into TabHRMSkillsDY (SkillsName,SkillsGroup) values ('手工焊','S2'); insert into TabHRMSkillsDY (SkillsName,SkillsGroup) values ('氩弧焊','S1')")
         Dim h As New HZHRM.HRMSkills
         Dim tv As New TreeView
         Quiet(Sub() h.LoadSkillsTree(tv))
-        Assert.Equal({"焊接", "焊接/电焊"}, Paths(tv.Nodes))
+        Assert.Equal({"焊接", "焊接/电焊", "焊接/电焊/手工电弧焊"}, Paths(tv.Nodes))
         Quiet(Sub() h.LoadSkills(tv))
-        Assert.Equal({"焊接", "焊接/电焊", "焊接/电焊/手工焊", "焊接/氩弧焊"}, Paths(tv.Nodes))
+        Assert.Equal({"焊接", "焊接/电焊", "焊接/电焊/手工电弧焊", "焊接/电焊/手工焊", "焊接/氩弧焊"}, Paths(tv.Nodes))
         Assert.Equal("Top_Skills", tv.Nodes(0).Tag)
         Assert.Equal({1, 0}, tv.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.ImageIndex))
+        Assert.Equal({1, 0}, tv.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.ImageIndex))
     End Sub
 
     <Fact>
