@@ -103,7 +103,7 @@ Partial Public Class HZHRM
                 Sqla = "select a.PayMonths,a.DDate, b.* from TabHRMPayslip a inner join  (" + vbCrLf
                 Sqla += "select distinct WageId," + vbCrLf
                 Sqla += subjectstring & vbCrLf
-                Sqla += "sum(cast(Money as decimal))as ' 'from TabHrmWage " + vbCrLf
+                Sqla += "sum(cast(Money as decimal(38,2)))as ' 'from TabHrmWage " + vbCrLf
                 Sqla += "group by WageId) b on a.DNum=b.WageId" + vbCrLf
                 Dim Tabadd As DataTable = dataset(Sqla).Tables(0)
                 Return Tabadd

@@ -301,7 +301,7 @@ Public Class RecordsTests
         For Each c In {"工号", "部门", "姓名", "备注", "基本工资", "加班费", "奖金"}
             t.Columns.Add(c)
         Next
-        t.Rows.Add("E01", "生产部", "张三", "", "3000", "200", "50")
+        t.Rows.Add("E01", "生产部", "张三", "", "3000", "200.25", "50")
         t.Rows.Add("E02", "品质部", "李四", "试用", "2500", "0", "50")
         Dim subjects As New CheckedListBox
         subjects.Items.Add("1-工资-基本工资", True)
@@ -310,11 +310,11 @@ Public Class RecordsTests
         Dim p As New HZHRM.HRMPayroll With {.DDate = Y & "-09-10", .DNum = "R7W1", .DTitle = "八月工资", .PayMonths = Y & "-08", .PayLb = "月薪", .Mark = "", .User = "admin"}
         Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() p.SavePayRoll(t, subjects)))
         Assert.Equal({"E01|生产部|张三", "E02|品质部|李四"}, Cells(Db.Table("select * from TabHRMPay where DNum='R7W1' order by EmId"), "EmId", "EmDpt", "EmName"))
-        Assert.Equal({"E01|基本工资|3000", "E01|加班费|200", "E02|基本工资|2500", "E02|加班费|0"}, Cells(Db.Table("select * from TabHrmWage where WageId='R7W1' order by JobNum, Id"), "JobNum", "SubjectName", "Money"))
+        Assert.Equal({"E01|基本工资|3000", "E01|加班费|200.25", "E02|基本工资|2500", "E02|加班费|0"}, Cells(Db.Table("select * from TabHrmWage where WageId='R7W1' order by JobNum, Id"), "JobNum", "SubjectName", "Money"))
         Dim pr = Quiet(Function() p.loadPayRoll("R7W1"))
-        Assert.Equal({"E01|张三|3000|200", "E02|李四|2500|0"}, Cells(pr, "Emid", "EmName", "基本工资", "加班费"))
+        Assert.Equal({"E01|张三|3000|200.25", "E02|李四|2500|0"}, Cells(pr, "Emid", "EmName", "基本工资", "加班费"))
         Dim m = Quiet(Function() p.CpyPayMonth())
-        Assert.Equal({Y & "-08|R7W1|5500|200|5700"}, Cells(m, "PayMonths", "WageId", "基本工资", "加班费", " "))
+        Assert.Equal({Y & "-08|R7W1|5500|200.25|5700.25"}, Cells(m, "PayMonths", "WageId", "基本工资", "加班费", " "))
     End Sub
 
     <Fact>
