@@ -234,7 +234,7 @@ Partial Public Class HZStore
                 str &= "[Number]='" & RowX("Number").ToString & "', [Price]='" _
                     & RowX("Price").ToString & "', [Money]='" _
                     & RowX("Money").ToString & "', " & vbCrLf
-                str &= "[PriceType]=null, [Sore]='" _
+                str &= "[PriceType]='" & RowX("PriceType").ToString & "', [Sore]='" _
                     & RowX("Sore").ToString & "', [Mark]='" _
                     & RowX("Mark").ToString & "'," & vbCrLf
                 str &= "[CreatePsn]=null" & vbCrLf

@@ -147,10 +147,10 @@ Public Class RecordsTests
         For Each c In {"Id", "EngNum", "SalesOrder", "WPX_Name", "dw", "Number", "Price", "Money", "PriceType", "Sore", "Mark"}
             t.Columns.Add(c)
         Next
-        t.Rows.Add(id, "E1", "PO1", "机箱", "台", "2", "100", "200", "", "A", "")
+        t.Rows.Add(id, "E1", "PO1", "机箱", "台", "2", "100", "200", "不含税", "A", "")
         t.Rows.Add("", "E2", "PO2", "机柜", "台", "1", "300", "300", "含税", "B", "急")
         Assert.True(Quiet(Function() s.SaveSalesDetail(t, "R7SO")))
-        Assert.Equal({"E1|PO1|机箱|2|200|", "E2|PO2|机柜|1|300|含税"},
+        Assert.Equal({"E1|PO1|机箱|2|200|不含税", "E2|PO2|机柜|1|300|含税"},
                      Cells(Db.Table("select * from TabSalesDetail where Num='R7SO' order by EngNum"), "EngNum", "SalesOrder", "WPX_Name", "Number", "Money", "PriceType"))
     End Sub
 
