@@ -147,10 +147,10 @@ Public Class RecordsTests
         For Each c In {"Id", "EngNum", "SalesOrder", "WPX_Name", "dw", "Number", "Price", "Money", "PriceType", "Sore", "Mark"}
             t.Columns.Add(c)
         Next
-        t.Rows.Add(id, "E1", "PO1", "机箱", "台", "2", "100", "200", "", "A", "")
+        t.Rows.Add(id, "E1", "PO1", "机箱", "台", "2", "100", "200", "不含税", "A", "")
         t.Rows.Add("", "E2", "PO2", "机柜", "台", "1", "300", "300", "含税", "B", "急")
         Assert.True(Quiet(Function() s.SaveSalesDetail(t, "R7SO")))
-        Assert.Equal({"E1|PO1|机箱|2|200|", "E2|PO2|机柜|1|300|含税"},
+        Assert.Equal({"E1|PO1|机箱|2|200|不含税", "E2|PO2|机柜|1|300|含税"},
                      Cells(Db.Table("select * from TabSalesDetail where Num='R7SO' order by EngNum"), "EngNum", "SalesOrder", "WPX_Name", "Number", "Money", "PriceType"))
     End Sub
 
@@ -186,11 +186,14 @@ Public Class RecordsTests
         Db.Exec(ins, "D1", "生产部", "C1", "C1")
         Db.Exec(ins, "D2", "一车间", "D1", "C1")
         Db.Exec(ins, "C2", "分公司", "0", "0")
+        Db.Exec(ins, "D3", "无上级", Nothing, "C1")
         Dim h As New HZHRM.HRMCpyDpt
         Dim tv As New TreeView
         Quiet(Sub() h.loadCpyDptTree(tv))
         Assert.Equal({"总公司", "总公司/生产部", "总公司/生产部/一车间", "分公司"}, Paths(tv.Nodes))
         Assert.Equal("TopCPY", tv.Nodes(0).Tag)
+        Quiet(Sub() h.loadCpyDptTree(tv, ""))
+        Assert.Equal(4, Paths(tv.Nodes).Count)
         Quiet(Sub() h.loadCpyDptTree(tv, " where Top_CPY='C1'"))
         Assert.Equal({"生产部", "生产部/一车间"}, Paths(tv.Nodes))
         Assert.Equal("D1", tv.SelectedNode.Name)
@@ -202,15 +205,17 @@ Public Class RecordsTests
         Dim g = "insert into TabHRMSkillsGroup (SkillsName,SkillsText,SkillsTopType,Top_Skills) values (@p0,@p1,@p2,@p3)"
         Db.Exec(g, "S1", "焊接", Nothing, "Top_Skills")
         Db.Exec(g, "S2", "电焊", "S1", "S1")
+        Db.Exec(g, "S3", "手工电弧焊", "S2", "S1")
         Db.Exec("insert into TabHRMSkillsDY (SkillsName,SkillsGroup) values ('手工焊','S2'); insert into TabHRMSkillsDY (SkillsName,SkillsGroup) values ('氩弧焊','S1')")
         Dim h As New HZHRM.HRMSkills
         Dim tv As New TreeView
         Quiet(Sub() h.LoadSkillsTree(tv))
-        Assert.Equal({"焊接", "焊接/电焊"}, Paths(tv.Nodes))
+        Assert.Equal({"焊接", "焊接/电焊", "焊接/电焊/手工电弧焊"}, Paths(tv.Nodes))
         Quiet(Sub() h.LoadSkills(tv))
-        Assert.Equal({"焊接", "焊接/电焊", "焊接/电焊/手工焊", "焊接/氩弧焊"}, Paths(tv.Nodes))
+        Assert.Equal({"焊接", "焊接/电焊", "焊接/电焊/手工电弧焊", "焊接/电焊/手工焊", "焊接/氩弧焊"}, Paths(tv.Nodes))
         Assert.Equal("Top_Skills", tv.Nodes(0).Tag)
         Assert.Equal({1, 0}, tv.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.ImageIndex))
+        Assert.Equal({1, 0}, tv.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.ImageIndex))
     End Sub
 
     <Fact>
@@ -296,7 +301,7 @@ Public Class RecordsTests
         For Each c In {"工号", "部门", "姓名", "备注", "基本工资", "加班费", "奖金"}
             t.Columns.Add(c)
         Next
-        t.Rows.Add("E01", "生产部", "张三", "", "3000", "200", "50")
+        t.Rows.Add("E01", "生产部", "张三", "", "3000", "200.25", "50")
         t.Rows.Add("E02", "品质部", "李四", "试用", "2500", "0", "50")
         Dim subjects As New CheckedListBox
         subjects.Items.Add("1-工资-基本工资", True)
@@ -305,11 +310,11 @@ Public Class RecordsTests
         Dim p As New HZHRM.HRMPayroll With {.DDate = Y & "-09-10", .DNum = "R7W1", .DTitle = "八月工资", .PayMonths = Y & "-08", .PayLb = "月薪", .Mark = "", .User = "admin"}
         Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() p.SavePayRoll(t, subjects)))
         Assert.Equal({"E01|生产部|张三", "E02|品质部|李四"}, Cells(Db.Table("select * from TabHRMPay where DNum='R7W1' order by EmId"), "EmId", "EmDpt", "EmName"))
-        Assert.Equal({"E01|基本工资|3000", "E01|加班费|200", "E02|基本工资|2500", "E02|加班费|0"}, Cells(Db.Table("select * from TabHrmWage where WageId='R7W1' order by JobNum, Id"), "JobNum", "SubjectName", "Money"))
+        Assert.Equal({"E01|基本工资|3000", "E01|加班费|200.25", "E02|基本工资|2500", "E02|加班费|0"}, Cells(Db.Table("select * from TabHrmWage where WageId='R7W1' order by JobNum, Id"), "JobNum", "SubjectName", "Money"))
         Dim pr = Quiet(Function() p.loadPayRoll("R7W1"))
-        Assert.Equal({"E01|张三|3000|200", "E02|李四|2500|0"}, Cells(pr, "Emid", "EmName", "基本工资", "加班费"))
+        Assert.Equal({"E01|张三|3000|200.25", "E02|李四|2500|0"}, Cells(pr, "Emid", "EmName", "基本工资", "加班费"))
         Dim m = Quiet(Function() p.CpyPayMonth())
-        Assert.Equal({Y & "-08|R7W1|5500|200|5700"}, Cells(m, "PayMonths", "WageId", "基本工资", "加班费", " "))
+        Assert.Equal({Y & "-08|R7W1|5500|200.25|5700.25"}, Cells(m, "PayMonths", "WageId", "基本工资", "加班费", " "))
     End Sub
 
     <Fact>
