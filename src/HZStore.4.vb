@@ -284,7 +284,7 @@ Partial Public Class HZStore
             Dim sql As String = ""
             sql = sql & "select convert(varchar(10),[CGX_GetDate],120) as CGX_GetDate ,[CG_GCID],[WPX_ID],[CG_WPFullName],[dw],[CGX_Number] "
             sql = sql & " ,isnull([price],'0.00') as price ,isnull([CGX_Price],'0.00') as CGX_Price from [VTabCGMXWP] "
-            sql = sql & " where CGX_GetDate is null or CGX_GetDate='' or CGX_GetDate between '" & Replace(startdate, "'", "''") & "' and '" & Replace(EndDate, "'", "''") & "'"
+            sql = sql & " where (CGX_GetDate is null or CGX_GetDate='' or CGX_GetDate between '" & Replace(startdate, "'", "''") & "' and '" & Replace(EndDate, "'", "''") & "')"
             sql = sql & value
             Dim dt As DataTable = GGL.dataset(sql).Tables(0)
             Return dt

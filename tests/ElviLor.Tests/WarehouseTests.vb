@@ -180,6 +180,7 @@ Public Class WarehouseTests
         Assert.Equal(2, cg.Rows.Count)
         Dim bd = W.loadByDateWp(" order by WPX_ID", "2026-12-01", "2026-12-31")
         Assert.Equal({"2026-12-05|YL00000007|8|2.5|2.4", "|YL00000012|3|0.00|2.4"}, bd.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r("CGX_GetDate"), r("WPX_ID"), r("CGX_Number"), r("price"), r("CGX_Price"))))
+        Assert.Empty(W.loadByDateWp(" and CG_GCID='GC02'", "2026-12-01", "2026-12-31").Rows)
         Dim mx = W.WPXMatrix(" where b.CCR_ID='CKRK20261210000001' order by j.LL_Id")
         Assert.Equal(3, mx.Rows.Count)
         Assert.Equal({"CKCK20261212000003", "CKCK20261213000004"}, mx.Select("WPX_ID = 'YL00000007'").Select(Function(r) r("LL_Id").ToString))
