@@ -308,9 +308,8 @@ Partial Public Class HZStore
                 sql = sql & "  SELECT  [WPX_ID], [CCR_Count]='0',[CCC_Count]='0',[CCR_Number]='0',[CCC_Number]='0',[CCR_Money]='0',[CCC_Money]='0', " & vbCrLf
                 ' Opening values are the closing values of the newest TabPD row. This runs before
                 ' the new TabPD row is inserted, so it reads the previous count. With no earlier
-                ' count it returns no rows and the opening is zero. Cast to numeric has scale 0,
-                ' which rounds fractions.
-                sql = sql & "  cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as numeric)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
+                ' count it returns no rows and the opening is zero.
+                sql = sql & "  cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
                 sql = sql & "  ) cc " & vbCrLf
                 ' An inner join, so materials missing from TabWP are left out of the count.
                 sql = sql & "  group by cc.wpx_id ) bb inner join TabWP dd on bb.wpx_id=dd.wpx_id  " & vbCrLf

@@ -51,7 +51,7 @@ Partial Public Class HZStore
             sql = sql & " ) b group by wpx_id " & vbCrLf
             sql = sql & "  union all  " & vbCrLf
             sql = sql & "  SELECT  [WPX_ID], [CCR_Count]='0',[CCC_Count]='0',[CCR_Number]='0',[CCC_Number]='0',[CCR_Money]='0',[CCC_Money]='0', " & vbCrLf
-            sql = sql & "  cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as numeric)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
+            sql = sql & "  cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
             sql = sql & "  ) cc " & vbCrLf
             sql = sql & "  group by cc.wpx_id ) bb inner join TabWP dd on bb.wpx_id=dd.wpx_id  " & vbCrLf
             ' Totals each item over three sources. These are approved receipts with no PDID yet,
@@ -105,7 +105,7 @@ Partial Public Class HZStore
             ' PD_LastNumber and PD_LastMoney. Every branch must keep the same nine columns in the
             ' same order, or its values shift into another total.
             sql = sql & " SELECT  [WPX_ID], [CCR_Count]='0',[CCC_Count]='0',[CCR_Number]='0',[CCC_Number]='0',[CCR_Money]='0',[CCC_Money]='0', " & vbCrLf
-            sql = sql & " cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as numeric)as PD_ThisMoney  FROM [VTabPDIIMXWPX] " & vbCrLf
+            sql = sql & " cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] " & vbCrLf
             ' Only the count with the latest pd_Datetime supplies opening figures. With no row in
             ' TabPD the subquery yields null, this branch adds no rows, and the opening values
             ' stay 0.
