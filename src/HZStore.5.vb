@@ -153,7 +153,7 @@ Partial Public Class HZStore
                     loadWidth10(U)
                     sumcolumn(U)
                 Case "盈利分析二"
-                    sqlText += "select C.EngNum,c.WPX_Name,sum(a.DD_Number) as DD_Number,avg(b.B_Price)AS B_Price ," & vbCrLf
+                    sqlText += "select C.EngNum,c.WPX_Name,avg(a.DD_Number) as DD_Number,sum(b.B_Price)AS B_Price ," & vbCrLf
                     sqlText += "sum(a.DD_Number * b.B_Price) as B_Money,c.Create_Number,c.G_Price," & vbCrLf
                     sqlText += "c.G_Money,c.H_Money,c.ALlMoney,sum(a.DD_Number * b.B_Price-c.ALlMoney) as ' '," & vbCrLf
                     sqlText += "cast(cast((sum(a.DD_Number * b.B_Price)-sum(c.ALlMoney))/" & vbCrLf
@@ -180,7 +180,7 @@ Partial Public Class HZStore
                     sqlText += "else" & vbCrLf
                     sqlText += "cast(cast((a.B_Money-a.ALlMoney)/a.B_Money * 100 as decimal(38,2))as varchar)+'%'" & vbCrLf
                     sqlText += "end" & vbCrLf
-                    sqlText += "from (select C.EngNum,c.WPX_Name,sum(a.DD_Number) as DD_Number,avg(b.B_Price)AS B_Price ," & vbCrLf
+                    sqlText += "from (select C.EngNum,c.WPX_Name,avg(a.DD_Number) as DD_Number,sum(b.B_Price)AS B_Price ," & vbCrLf
                     sqlText += "sum(a.DD_Number * b.B_Price) as B_Money,c.Create_Number,c.G_Price," & vbCrLf
                     sqlText += "c.G_Money,c.H_Money,c.ALlMoney" & vbCrLf
                     sqlText += "from TabEngNum  a left join TabItemsPrice b on a.WPX_Name=b.WPX_Name " & vbCrLf

@@ -108,14 +108,17 @@ Public Class ProductionTests
         Assert.Equal(40.0, CDbl(r(" ")))
         Assert.Equal("报价金额", Col(g, "B_Money").Header.Caption)
         Assert.Contains("总金额: " & Money(190), Footer(g))
+        Price("杯垫", "丝印", 0.5D)
         Dim g2 As New UltraGrid
         Assert.Empty(MsgBoxes.Capture(Sub() w.SumStatistics("盈利分析二", g2, "")))
+        r = Rows(g2).Select("EngNum='P6-E1'")(0)
+        Assert.Equal({100D, 1.5D, 150D}, {"DD_Number", "B_Price", "B_Money"}.Select(Function(c) CDec(r(c))))
         r = Rows(g2).Select("EngNum='P6-E2'")(0)
         Assert.Equal(75.0, CDbl(r("B_Money")))
         Assert.Equal(-45.0, CDbl(r(" ")))
         Assert.Equal("-60.00%", r("  ").ToString)
         Assert.Equal("-1000.00%", Rows(g2).Select("EngNum='P6-E3'")(0)("  ").ToString)
-        Assert.Contains(": " & Money(-15), Footer(g2))
+        Assert.Contains(": " & Money(35), Footer(g2))
     End Sub
 
     <Fact>
