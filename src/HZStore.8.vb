@@ -121,10 +121,10 @@ Partial Public Class HZStore
             str += "b.Documentary,a.[EngNum],b.WPX_Name, b.[GroupB]," & vbCrLf
             str += "b.G_X,a.[CreateNumber],''as ActualNum,a.[TaskMonth]+a.[PdtDate] as PdtDate FROM" & vbCrLf
             str += "[TabTaskArrangement] a inner join TabTaskAgt b " & vbCrLf
-            str += "on a.EngNum=b.EngNum and a.GroupB=b.GroupB" & vbCrLf
+            str += "on a.EngNum=b.EngNum and a.GroupB=b.GroupB and a.TaskMonth=b.TaskMonth" & vbCrLf
             str += "where a.[TaskMonth]+a.[PdtDate] between '" & Replace(StartDate, "'", "''") & "' and '" & Replace(EndDate, "'", "''") & "'" & vbCrLf
             str += " and a.CreateNumber<>'' and a.CreateNumber<>'0'" & vbCrLf
-            str += "order by a.PdtDate asc" & vbCrLf
+            str += "order by a.TaskMonth,a.PdtDate asc" & vbCrLf
             Dim DTab As DataTable = GGL.dataset(str).Tables(0)
             GGL.LoadUGrid(u)
             u.DataSource = GGL.HasTab(DTab, hasDailyAgt)

@@ -152,18 +152,17 @@ Public Class ProductionTests
     Public Sub DailyAgendaListsArrangedDaysInRange()
         Reset()
         Db.Exec("insert into TabTaskAgt(Documentary,EngNum,WPX_Name,GroupB,G_X,TaskMonth) values('张三','P6-T1','杯垫','A组','印刷','202603')")
+        Db.Exec("insert into TabTaskAgt(Documentary,EngNum,WPX_Name,GroupB,G_X,TaskMonth) values('李四','P6-T1','杯垫','A组','印刷','202602')")
+        Db.Exec("insert into TabTaskArrangement(EngNum,GroupB,PdtDate,CreateNumber,TaskMonth) values('P6-T1','A组','26',10,'202602')")
         Dim days As New Dictionary(Of String, Integer) From {{"05", 30}, {"03", 20}, {"04", 0}, {"20", 40}}
         For Each kv In days
             Db.Exec("insert into TabTaskArrangement(EngNum,GroupB,PdtDate,CreateNumber,TaskMonth) values('P6-T1','A组',@p0,@p1,'202603')", kv.Key, kv.Value)
         Next
         Dim g As New UltraGrid
-        Assert.Empty(MsgBoxes.Capture(Sub() Call New HZStore.DailyAgt().LoadDailyAgt(g, "20260301", "20260310")))
+        Assert.Empty(MsgBoxes.Capture(Sub() Call New HZStore.DailyAgt().LoadDailyAgt(g, "20260225", "20260310")))
         Dim t As DataTable = Rows(g)
-        Assert.Equal(2, t.Rows.Count)
-        Assert.Equal("20260303", t.Rows(0)("PdtDate"))
-        Assert.Equal(20, CInt(t.Rows(0)("CreateNumber")))
-        Assert.Equal("20260305", t.Rows(1)("PdtDate"))
-        Assert.Equal("张三", t.Rows(1)("Documentary"))
+        Assert.Equal({"20260226|李四", "20260303|张三", "20260305|张三"}, t.Rows.Cast(Of DataRow).Select(Function(r) r("PdtDate") & "|" & r("Documentary")))
+        Assert.Equal(20, CInt(t.Rows(1)("CreateNumber")))
         Assert.Equal("安排生产数量", Col(g, "CreateNumber").Header.Caption)
         Assert.Equal("实际生产数量", Col(g, "ActualNum").Header.Caption)
         Assert.Equal(118, Col(g, "WPX_Name").Width)
