@@ -24,7 +24,7 @@ Partial Public Class HZStore
             sum1 = "cast(a.Number as float)"
             For Each dr In CT.Rows
                 str &= "sum( case StartDate when'" & dr.Item("StartDate").ToString & "' then  cast(number as float) else '0'end) [" & dr.Item("StartDate").ToString & "-L]," & vbNewLine
-                sum1 += "-[" & dr.Item("StartDate").ToString & "-L]" & vbNewLine
+                sum1 += "-isnull([" & dr.Item("StartDate").ToString & "-L],0)" & vbNewLine
             Next
 
             Dim Selsql As String = ""

@@ -297,6 +297,7 @@ Public Class ProductionTests
         Assert.Equal(30.0, CDbl(r("2026-03-03-L")))
         Assert.Equal(20.0, CDbl(r("2026-03-05-L")))
         Assert.Equal(50.0, CDbl(r("Residual")))
+        Assert.Equal(50.0, CDbl(t.Select("Dnum='BL02'")(0)("Residual")))
         Assert.Equal("剩余备料", Col(g, "Residual").Header.Caption)
         Assert.Equal("备料日期", Col(g, "StartDate").Header.Caption)
         Assert.True(Col(g, "DnumA").Hidden)
