@@ -202,7 +202,7 @@ Partial Public Class HZStore
             sql &= "left join TabScreenSum01 b on a.EngNum=b.EngNum and a.GroupB=b.GroupB  and a.DW=b.DW and Monthly='" & Monthly & "' " & vbNewLine
 
             sql &= "where Production='丝印' "
-            sql &= "  and StartDate <'" & SqlText(EndDateMonths) & "'"
+            sql &= "  and StartDate <='" & SqlText(EndDateMonths) & "'"
             sql &= "and a.KLNum<>'' ) b on a.EngNum=b.EngNum " & vbNewLine
             Dim DT As DataTable = GGL.dataset(sql).Tables(0)
             Return DT

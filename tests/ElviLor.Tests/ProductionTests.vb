@@ -308,7 +308,7 @@ Public Class ProductionTests
     Public Sub ScreenSummarySavesAndRefusesOnceCheckedOut()
         Reset()
         Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-10','P6-S1','鼠标垫','A组','张','200')")
-        Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-12','P6-S2','鼠标垫','B组','李','100')")
+        Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-31','P6-S2','鼠标垫','B组','李','100')")
         Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('印刷','2026-03-12','P6-S3','杯垫','B组','李','100')")
         Db.Exec("insert into TabScreenSum01(EngNum,GroupB,DW,Monthly,All_GX,AllLink,G_Price,KLNum) values('P6-S1','A组','张','202603','3','2',0.5,200)")
         Dim y As New HZStore.Yield
@@ -323,6 +323,7 @@ Public Class ProductionTests
         Assert.Equal("false", s1("finishProject").ToString)
         Dim s2 As DataRow = t.Select("EngNum='P6-S2'")(0)
         Assert.True(IsDBNull(s2("G_Price")))
+        Assert.Equal("李", s2("DW"))
         Assert.Empty(MsgBoxes.Capture(Sub() y.SaveScreenSum(g, month, "admin")))
         s1("All_GX") = "4" : s1("G_Price") = 0.6D
         s2("All_GX") = "1" : s2("KLNum") = "abc"
