@@ -24,7 +24,7 @@ Partial Public Class HZStore
             sum1 = "cast(a.Number as float)"
             For Each dr In CT.Rows
                 str &= "sum( case StartDate when'" & dr.Item("StartDate").ToString & "' then  cast(number as float) else '0'end) [" & dr.Item("StartDate").ToString & "-L]," & vbNewLine
-                sum1 += "-[" & dr.Item("StartDate").ToString & "-L]" & vbNewLine
+                sum1 += "-isnull([" & dr.Item("StartDate").ToString & "-L],0)" & vbNewLine
             Next
 
             Dim Selsql As String = ""
@@ -202,7 +202,7 @@ Partial Public Class HZStore
             sql &= "left join TabScreenSum01 b on a.EngNum=b.EngNum and a.GroupB=b.GroupB  and a.DW=b.DW and Monthly='" & Monthly & "' " & vbNewLine
 
             sql &= "where Production='丝印' "
-            sql &= "  and StartDate <'" & SqlText(EndDateMonths) & "'"
+            sql &= "  and StartDate <='" & SqlText(EndDateMonths) & "'"
             sql &= "and a.KLNum<>'' ) b on a.EngNum=b.EngNum " & vbNewLine
             Dim DT As DataTable = GGL.dataset(sql).Tables(0)
             Return DT

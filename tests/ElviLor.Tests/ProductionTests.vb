@@ -108,14 +108,17 @@ Public Class ProductionTests
         Assert.Equal(40.0, CDbl(r(" ")))
         Assert.Equal("报价金额", Col(g, "B_Money").Header.Caption)
         Assert.Contains("总金额: " & Money(190), Footer(g))
+        Price("杯垫", "丝印", 0.5D)
         Dim g2 As New UltraGrid
         Assert.Empty(MsgBoxes.Capture(Sub() w.SumStatistics("盈利分析二", g2, "")))
+        r = Rows(g2).Select("EngNum='P6-E1'")(0)
+        Assert.Equal({100D, 1.5D, 150D}, {"DD_Number", "B_Price", "B_Money"}.Select(Function(c) CDec(r(c))))
         r = Rows(g2).Select("EngNum='P6-E2'")(0)
         Assert.Equal(75.0, CDbl(r("B_Money")))
         Assert.Equal(-45.0, CDbl(r(" ")))
         Assert.Equal("-60.00%", r("  ").ToString)
         Assert.Equal("-1000.00%", Rows(g2).Select("EngNum='P6-E3'")(0)("  ").ToString)
-        Assert.Contains(": " & Money(-15), Footer(g2))
+        Assert.Contains(": " & Money(35), Footer(g2))
     End Sub
 
     <Fact>
@@ -149,18 +152,17 @@ Public Class ProductionTests
     Public Sub DailyAgendaListsArrangedDaysInRange()
         Reset()
         Db.Exec("insert into TabTaskAgt(Documentary,EngNum,WPX_Name,GroupB,G_X,TaskMonth) values('张三','P6-T1','杯垫','A组','印刷','202603')")
+        Db.Exec("insert into TabTaskAgt(Documentary,EngNum,WPX_Name,GroupB,G_X,TaskMonth) values('李四','P6-T1','杯垫','A组','印刷','202602')")
+        Db.Exec("insert into TabTaskArrangement(EngNum,GroupB,PdtDate,CreateNumber,TaskMonth) values('P6-T1','A组','26',10,'202602')")
         Dim days As New Dictionary(Of String, Integer) From {{"05", 30}, {"03", 20}, {"04", 0}, {"20", 40}}
         For Each kv In days
             Db.Exec("insert into TabTaskArrangement(EngNum,GroupB,PdtDate,CreateNumber,TaskMonth) values('P6-T1','A组',@p0,@p1,'202603')", kv.Key, kv.Value)
         Next
         Dim g As New UltraGrid
-        Assert.Empty(MsgBoxes.Capture(Sub() Call New HZStore.DailyAgt().LoadDailyAgt(g, "20260301", "20260310")))
+        Assert.Empty(MsgBoxes.Capture(Sub() Call New HZStore.DailyAgt().LoadDailyAgt(g, "20260225", "20260310")))
         Dim t As DataTable = Rows(g)
-        Assert.Equal(2, t.Rows.Count)
-        Assert.Equal("20260303", t.Rows(0)("PdtDate"))
-        Assert.Equal(20, CInt(t.Rows(0)("CreateNumber")))
-        Assert.Equal("20260305", t.Rows(1)("PdtDate"))
-        Assert.Equal("张三", t.Rows(1)("Documentary"))
+        Assert.Equal({"20260226|李四", "20260303|张三", "20260305|张三"}, t.Rows.Cast(Of DataRow).Select(Function(r) r("PdtDate") & "|" & r("Documentary")))
+        Assert.Equal(20, CInt(t.Rows(1)("CreateNumber")))
         Assert.Equal("安排生产数量", Col(g, "CreateNumber").Header.Caption)
         Assert.Equal("实际生产数量", Col(g, "ActualNum").Header.Caption)
         Assert.Equal(118, Col(g, "WPX_Name").Width)
@@ -295,6 +297,7 @@ Public Class ProductionTests
         Assert.Equal(30.0, CDbl(r("2026-03-03-L")))
         Assert.Equal(20.0, CDbl(r("2026-03-05-L")))
         Assert.Equal(50.0, CDbl(r("Residual")))
+        Assert.Equal(50.0, CDbl(t.Select("Dnum='BL02'")(0)("Residual")))
         Assert.Equal("剩余备料", Col(g, "Residual").Header.Caption)
         Assert.Equal("备料日期", Col(g, "StartDate").Header.Caption)
         Assert.True(Col(g, "DnumA").Hidden)
@@ -305,7 +308,7 @@ Public Class ProductionTests
     Public Sub ScreenSummarySavesAndRefusesOnceCheckedOut()
         Reset()
         Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-10','P6-S1','鼠标垫','A组','张','200')")
-        Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-12','P6-S2','鼠标垫','B组','李','100')")
+        Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('丝印','2026-03-31','P6-S2','鼠标垫','B组','李','100')")
         Db.Exec("insert into TabProductionRecords(Production,StartDate,EngNum,WPX_Name,GroupB,DW,KLNum) values('印刷','2026-03-12','P6-S3','杯垫','B组','李','100')")
         Db.Exec("insert into TabScreenSum01(EngNum,GroupB,DW,Monthly,All_GX,AllLink,G_Price,KLNum) values('P6-S1','A组','张','202603','3','2',0.5,200)")
         Dim y As New HZStore.Yield
@@ -320,6 +323,7 @@ Public Class ProductionTests
         Assert.Equal("false", s1("finishProject").ToString)
         Dim s2 As DataRow = t.Select("EngNum='P6-S2'")(0)
         Assert.True(IsDBNull(s2("G_Price")))
+        Assert.Equal("李", s2("DW"))
         Assert.Empty(MsgBoxes.Capture(Sub() y.SaveScreenSum(g, month, "admin")))
         s1("All_GX") = "4" : s1("G_Price") = 0.6D
         s2("All_GX") = "1" : s2("KLNum") = "abc"
