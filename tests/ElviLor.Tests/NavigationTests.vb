@@ -76,7 +76,8 @@ Public Class NavigationTests
         Assert.Equal("出库明细:False/True", State(Item(menu, "M1", "M12", "M121")))
         Assert.Equal(0, Item(menu, "M2").DropDownItems.Count)
 
-        ' LogTab and the tree read the TabHRMCode tree (see the report)
+        ' LogTab and the tree read TabHRMCode and TabHRMTwo, not TabCode and TabTwo as the menus do
+        ' (src/HZStore.vb says so); Seed fills both alike
         login.LogTab("NV1")
         Assert.Equal({"仓库|0|0", "入库|1|0", "出库|0|1", "出库明细|0|0", "报表|0|0", "孤项|0|0"},
                      login.LoginTab.Rows.Cast(Of DataRow).Select(Function(r) r("SysGroupText") & "|" & Convert.ToInt32(r("enable")) & "|" & Convert.ToInt32(r("visible"))).ToArray())

@@ -25,10 +25,10 @@ Public Class WarehouseTests
         Db.Exec("insert into TabDepatement (DP_ID, DP_Name) values (@p0, @p1)", "D1", "生产部")
         Db.Exec("insert into TabAuthors (QY_ID, AU_jName) values (@p0, @p1)", "A1", "供应商甲")
         Db.Exec("insert into TabCKS (CK_ID, CK_Name) values (@p0, @p1)", "K1", "一号仓")
-        GoodsIn(Y, "CKRK20261210000001", "已审核", "2026-12-10", {"YL00000007", 10, 2.5}, {"YL00000012", 5, 4})
-        GoodsIn(Y, "CKRK20261211000002", "未审核", "2026-12-11", {"YL00000007", 100, 1})
-        GoodsOut(Y, "CKCK20261212000003", "已审核", "2026-12-12", {"YL00000007", 4, 2.5})
-        GoodsOut(Y, "CKCK20261213000004", "未审核", "2026-12-13", {"YL00000007", 50, 2.5})
+        Slip(Y, "CKRK20261210000001", "已审核", "2026-12-10", {"YL00000007", 10, 2.5}, {"YL00000012", 5, 4})
+        Slip(Y, "CKRK20261211000002", "未审核", "2026-12-11", {"YL00000007", 100, 1})
+        Slip(Y, "CKCK20261212000003", "已审核", "2026-12-12", {"YL00000007", 4, 2.5})
+        Slip(Y, "CKCK20261213000004", "未审核", "2026-12-13", {"YL00000007", 50, 2.5})
         Requisition(Y, "SG1", "已审核", "1", {"YL00000007", 8, "2.5"}, {"YL00000012", 3, "4"})
         Requisition(Y, "SG2", "未审核", "0", {"YL00000007", 30, "2.5"})
         Requisition(Y, "SG3", "已审核", "0", {"YL00000007", 2, "2.5"})
@@ -38,10 +38,16 @@ Public Class WarehouseTests
         PurchaseLine(Y, "CG1-3", "YL00000007", "6", "2.5", "2026-11-01")
     End Sub
 
-    Private Sub GoodsIn(ByVal year As String, ByVal id As String, ByVal state As String, ByVal day As String, ByVal ParamArray lines()() As Object)
-        Db.Exec("insert into VTabCCRDJ (fDateKey, CCR_ID, Psn_ID, Psn_ID2, Psn_ID3, GC_ID, CCR_date, CCR_Mark, PoNum, SH_Staus, SH_Psn, SH_Date, CreatePsn, CreateDate) values (@p0, @p1, 'A1', 'E1', '生产部', 'GC01', @p2, '备注', 'PO1', @p3, 'E2', @p2, 'E1', @p2)", year, id, day, state)
+    ' A goods-in (CKRK...) or goods-out (CKCK...) slip and its lines {material, quantity, price}.
+    Private Sub Slip(ByVal year As String, ByVal id As String, ByVal state As String, ByVal day As String, ByVal ParamArray lines()() As Object)
+        Dim k As String = If(id.StartsWith("CKRK"), "CCR", "CCC")
+        If k = "CCR" Then
+            Db.Exec("insert into VTabCCRDJ (fDateKey, CCR_ID, Psn_ID, Psn_ID2, Psn_ID3, GC_ID, CCR_date, CCR_Mark, PoNum, SH_Staus, SH_Psn, SH_Date, CreatePsn, CreateDate) values (@p0, @p1, 'A1', 'E1', '生产部', 'GC01', @p2, '备注', 'PO1', @p3, 'E2', @p2, 'E1', @p2)", year, id, day, state)
+        Else
+            Db.Exec("insert into VTabCCCDJ (fDateKey, CCC_ID, Psn_ID, Psn_ID2, Psn_ID3, LL_ID, DP_ID, LL_Date, GC_ID, CC_Mark, SH_Staus, SH_Psn, SH_Date, CreatePsn, CreateDate) values (@p0, @p1, 'E1', 'E1', 'E2', @p1, 'D1', @p2, 'GC01', '领料', @p3, 'E2', @p2, 'E1', @p2)", year, id, day, state)
+        End If
         For i = 0 To lines.Length - 1
-            Db.Exec("insert into VTabCCRMXWPX (fDateKey, CCRWPX_ID, CCR_ID, WPX_ID, WPX_ALLName, CCR_Number, CCR_Price, CK_ID, SH_Number, SH_Price) values (@p0, @p1, @p2, @p3, '', @p4, @p5, 'K1', @p4, @p5)", year, id & "-" & i, id, lines(i)(0), lines(i)(1), lines(i)(2).ToString)
+            Db.Exec("insert into VTab" & k & "MXWPX (fDateKey, " & k & "WPX_ID, " & k & "_ID, WPX_ID, WPX_ALLName, " & k & "_Number, " & k & "_Price, CK_ID, SH_Number, SH_Price) values (@p0, @p1, @p2, @p3, '', @p4, @p5, 'K1', @p4, @p5)", year, id & "-" & i, id, lines(i)(0), lines(i)(1), lines(i)(2).ToString)
         Next
     End Sub
 
@@ -54,13 +60,6 @@ Public Class WarehouseTests
 
     Private Sub PurchaseLine(ByVal year As String, ByVal n As String, ByVal wpx As String, ByVal num As String, ByVal price As String, ByVal day As String)
         Db.Exec("insert into VTabCGMXWP (fDateKey, CGX_ID, CG_ID, CG_GCID, CG_WPFullName, dw, CGX_Number, CGX_Price, CGX_GetDate, WPX_ID, SG_ID, price, Staus) values (@p0, @p1, 'CG1', 'GC01', '品' + @p1, '张', @p2, '2.4', @p3, @p4, 'SG1', @p5, '已采购')", year, n, num, day, wpx, price)
-    End Sub
-
-    Private Sub GoodsOut(ByVal year As String, ByVal id As String, ByVal state As String, ByVal day As String, ByVal ParamArray lines()() As Object)
-        Db.Exec("insert into VTabCCCDJ (fDateKey, CCC_ID, Psn_ID, Psn_ID2, Psn_ID3, LL_ID, DP_ID, LL_Date, GC_ID, CC_Mark, SH_Staus, SH_Psn, SH_Date, CreatePsn, CreateDate) values (@p0, @p1, 'E1', 'E1', 'E2', @p1, 'D1', @p2, 'GC01', '领料', @p3, 'E2', @p2, 'E1', @p2)", year, id, day, state)
-        For i = 0 To lines.Length - 1
-            Db.Exec("insert into VTabCCCMXWPX (fDateKey, CCCWPX_ID, CCC_ID, WPX_ID, WPX_ALLName, CCC_Number, CCC_Price, CK_ID, SH_Number, SH_Price) values (@p0, @p1, @p2, @p3, '', @p4, @p5, 'K1', @p4, @p5)", year, id & "-" & i, id, lines(i)(0), lines(i)(1), lines(i)(2).ToString)
-        Next
     End Sub
 
     Private Shared Function Row(ByVal dt As DataTable, ByVal col As String, ByVal value As String) As DataRow
@@ -89,8 +88,8 @@ Public Class WarehouseTests
         For Each t In {"TabCCCDJ", "TabCCCMXWPX", "TabCCRDJ", "TabCCRMXWPX", "TabCGDJ", "TabCGMXWP", "TabPDIIMXWPX", "TabSGDJ", "TabSGMXWP"}
             Assert.Equal(2, CInt(Db.Table("select count(*) from sysobjects where type = 'U' and name in ('" & t & Y & "', '" & t & py & "')").Rows(0)(0)))
         Next
-        GoodsIn(py, "CKRK20251230000009", "已审核", py & "-12-30", {"YL00000012", 7, 4})
-        GoodsOut(py, "CKCK20251231000010", "已审核", py & "-12-31", {"YL00000012", 1, 4})
+        Slip(py, "CKRK20251230000009", "已审核", py & "-12-30", {"YL00000012", 7, 4})
+        Slip(py, "CKCK20251231000010", "已审核", py & "-12-31", {"YL00000012", 1, 4})
         Requisition(py, "SG9", "已审核", "1", {"YL00000012", 6, "4"})
         PurchaseLine(py, "CG9-1", "YL00000012", "6", "4", Nothing)
         Db.Exec("insert into VTabCGDJ (fDateKey, CG_ID) values (@p0, 'CG9')", py)
@@ -150,7 +149,7 @@ Public Class WarehouseTests
         Assert.Equal("一号仓", wp.Rows(0)("CK_Name"))
         Dim cw As DataTable = W.CCRWP("GC01")
         Assert.Equal({8D, 20D}, {CDec(Row(cw, "WPX_ID", "YL00000007")("SGM_HNumber")), CDec(Row(cw, "WPX_ID", "YL00000007")("AllMoney"))})
-        Assert.Equal({"CKRK20261210000001", "CKRK20261211000002"}.Length, W.CCRPlanDJ("PO1", "YL00000007").Rows.Count)
+        Assert.Equal({10D, 100D}, W.CCRPlanDJ("PO1", "YL00000007").Rows.Cast(Of DataRow).Select(Function(r) CDec(r("SH_Number"))))
         Assert.Equal(0, W.CCRPlanDJ("PO2", "YL00000007").Rows.Count)
     End Sub
 
@@ -220,10 +219,10 @@ Public Class WarehouseTests
 
     <Fact>
     Public Sub SecondCountCarriesTheFirstForwardAndCountsOnlyNewSlips()
-        GoodsIn(Y, "CKRK20261213000007", "已审核", "2026-12-13", {"YL00000012", 1, 0.5})
+        Slip(Y, "CKRK20261213000007", "已审核", "2026-12-13", {"YL00000012", 1, 0.5})
         Assert.Equal({"盘点成功"}, Count("PD1", "2026-12-14"))
-        GoodsIn(Y, "CKRK20261215000005", "已审核", "2026-12-15", {"YL00000007", 20, 3})
-        GoodsOut(Y, "CKCK20261215000006", "已审核", "2026-12-15", {"YL00000012", 2, 4})
+        Slip(Y, "CKRK20261215000005", "已审核", "2026-12-15", {"YL00000007", 20, 3})
+        Slip(Y, "CKCK20261215000006", "已审核", "2026-12-15", {"YL00000012", 2, 4})
         Dim t = W.LoadPd("", "PD2", New DataTable, New UltraGrid)
         Dim cols = {"pd_LastNumber", "Pd_LastMoney", "CCR_Number", "CCR_Money", "CCC_Number", "CCC_Money", "PD_ThisNumber", "PD_ThisMoney"}
         Assert.Equal({6D, 15D, 20D, 60D, 0D, 0D, 26D, 75D}, cols.Select(Function(c) CDec(Row(t, "WPX_ID", "YL00000007")(c))))
