@@ -155,7 +155,10 @@ Namespace Infragistics.Win.UltraWinGrid
             gc.HeaderText = column.Header.Caption
             gc.Width = Math.Max(gc.MinimumWidth, column.Width)
             If gc.Visible = column.Hidden Then
-                If column.Hidden AndAlso _view.CurrentCell IsNot Nothing AndAlso _view.CurrentCell.OwningColumn Is gc Then CommitEdit() : _view.CurrentCell = Nothing
+                If column.Hidden AndAlso _view.CurrentCell IsNot Nothing AndAlso _view.CurrentCell.OwningColumn Is gc Then
+                    CommitEdit()
+                    _view.CurrentCell = Nothing
+                End If
                 gc.Visible = Not column.Hidden
             End If
             Dim action As CellClickAction = ColumnClickAction(column, bandAction)
