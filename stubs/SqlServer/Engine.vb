@@ -323,18 +323,18 @@ Public Class Engine
             sets.Add(q & " = " & BitExpr(q))
             cols.Add(q)
         Next
-        For Each c As String In o.NumCols
+        For Each c As String In o.NumCols.Concat(o.DecCols)
             Dim q As String = TSql.QI(c)
-            cond.Add("(typeof(NEW." & q & ") = 'text' AND trim(NEW." & q & ") = '')")
-            sets.Add(q & " = (CASE WHEN typeof(" & q & ") = 'text' AND trim(" & q & ") = '' THEN 0 ELSE " & q & " END)")
+            Dim isEmpty As String = "(typeof(NEW." & q & ") = 'text' AND trim(NEW." & q & ") = '')"
+            cond.Add(isEmpty)
+            If o.DecCols.Contains(c) Then
+                empty.Add(isEmpty)
+            Else
+                sets.Add(q & " = (CASE WHEN typeof(" & q & ") = 'text' AND trim(" & q & ") = '' THEN 0 ELSE " & q & " END)")
+            End If
             cols.Add(q)
         Next
-        For Each c As String In o.DecCols
-            empty.Add("(typeof(NEW." & TSql.QI(c) & ") = 'text' AND trim(NEW." & TSql.QI(c) & ") = '')")
-            cols.Add(TSql.QI(c))
-        Next
         If cols.Count = 0 Then Return
-        cond.AddRange(empty)
         Dim body As String = " WHEN " & String.Join(" OR ", cond) & " BEGIN "
         If empty.Count > 0 Then body &= "SELECT RAISE(ABORT, 'Error converting data type varchar to numeric.') WHERE " & String.Join(" OR ", empty) & "; "
         If sets.Count > 0 Then body &= "UPDATE " & TSql.QI(o.Name) & " SET " & String.Join(", ", sets) & " WHERE rowid = NEW.rowid; "
