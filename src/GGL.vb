@@ -23,12 +23,13 @@ Public Module GGL
             Return False
         End Try
     End Function
-    Public Function dataset(ByVal cmdSQL As String) As DataSet
+    Public Function dataset(ByVal cmdSQL As String, ByVal ParamArray Parms() As SqlParameter) As DataSet
         Dim ds As New DataSet()
         Try
             Using conn As New SqlConnection(strCon)
                 If conn.State = ConnectionState.Closed Then conn.Open()
                 Dim Oda As SqlDataAdapter = New SqlDataAdapter(cmdSQL, conn)
+                Oda.SelectCommand.Parameters.AddRange(Parms)
                 Oda.Fill(ds)
                 conn.Close()
             End Using
@@ -49,11 +50,12 @@ Public Module GGL
             Return (Nothing)
         End Try
     End Function
-    Public Function ExcQSQL(ByVal cmdSQL As String) As Integer
+    Public Function ExcQSQL(ByVal cmdSQL As String, ByVal ParamArray Parms() As SqlParameter) As Integer
         Try
             Using conn As New SqlConnection(strCon)
                 If conn.State = ConnectionState.Closed Then conn.Open()
                 Dim cmd As New sqlCommand(cmdSQL, conn)
+                cmd.Parameters.AddRange(Parms)
                 Return cmd.ExecuteNonQuery()
             End Using
         Catch ex As Exception

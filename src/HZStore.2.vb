@@ -4,30 +4,18 @@ Partial Public Class HZStore
         Public Sub SaveCptalone(ByVal NewCptalone As HZStore.Cptalone)
             Try
                 Dim str As String = ""
-                str &= "if exists (SELECT * FROM [TabCptalone] where CptaloneNum='" & NewCptalone.CptaloneNum & "')" & vbCrLf
+                str &= "if exists (SELECT * FROM [TabCptalone] where CptaloneNum=@CptaloneNum)" & vbCrLf
                 str &= "begin" & vbCrLf
                 str &= "UPDATE [TabCptalone]" & vbCrLf
                 str &= "SET " & vbCrLf
-                str &= "[StartDate]='" & NewCptalone.StartDate & "',[Customer]='" _
-                    & NewCptalone.Customer & "',[CptaloneNum]='" _
-                    & NewCptalone.CptaloneNum & "', " & vbCrLf
-                str &= "[WPX_Name]='" & NewCptalone.WPX_Name & "', [Number]='" _
-                    & NewCptalone.Number & "', [Price]='" _
-                    & NewCptalone.Price & "', " & vbCrLf
-                str &= "[Money]='" & NewCptalone.Money & "', [Dty]='" _
-                    & NewCptalone.Dty & "', [Groupb]='" _
-                    & NewCptalone.Groupb & "', " & vbCrLf
+                str &= "[StartDate]=@StartDate,[Customer]=@Customer,[CptaloneNum]=@CptaloneNum, " & vbCrLf
+                str &= "[WPX_Name]=@WPX_Name, [Number]=@Number, [Price]=@Price, " & vbCrLf
+                str &= "[Money]=@Money, [Dty]=@Dty, [Groupb]=@Groupb, " & vbCrLf
 
-                str &= "[Reason]='" & NewCptalone.Reason & "', [Responsible]='" _
-                    & NewCptalone.Responsible & "', [Materials]='" _
-                    & NewCptalone.Materials & "', " & vbCrLf
-                str &= "[MaterialNum]='" & NewCptalone.MaterialNum & "', [MtlPrice]='" _
-                    & NewCptalone.MtlPrice & "', [Stainmoney]='" _
-                    & NewCptalone.Stainmoney & "', " & vbCrLf
-                str &= "[MaterialsMoney]='" & NewCptalone.MaterialsMoney & "', [Mpl]='" _
-                    & NewCptalone.Mpl & "',[MplMoney]='" _
-                    & NewCptalone.MplMoney & "', " & vbCrLf
-                str &= "[CreatePsn]='" & NewCptalone.CreatePsn & "',[EngNum]='" & NewCptalone.EngNum & "' WHERE [CptaloneNum]='" & NewCptalone.CptaloneNum & "'" & vbCrLf
+                str &= "[Reason]=@Reason, [Responsible]=@Responsible, [Materials]=@Materials, " & vbCrLf
+                str &= "[MaterialNum]=@MaterialNum, [MtlPrice]=@MtlPrice, [Stainmoney]=@Stainmoney, " & vbCrLf
+                str &= "[MaterialsMoney]=@MaterialsMoney, [Mpl]=@Mpl,[MplMoney]=@MplMoney, " & vbCrLf
+                str &= "[CreatePsn]=@CreatePsn,[EngNum]=@EngNum WHERE [CptaloneNum]=@CptaloneNum" & vbCrLf
                 str &= "end else begin " & vbCrLf
                 str &= "INSERT INTO [TabCptalone]" & vbCrLf
                 str &= "(" & vbCrLf
@@ -41,27 +29,21 @@ Partial Public Class HZStore
                 str &= "[CreatePsn],[EngNum])" & vbCrLf
 
                 str &= "VALUES(" & vbCrLf
-                str &= "'" & NewCptalone.StartDate & "','" _
-                    & NewCptalone.Customer & "','" _
-                    & NewCptalone.CptaloneNum & "'," & vbCrLf
-                str &= "'" & NewCptalone.WPX_Name & "','" _
-                    & NewCptalone.Number & "','" _
-                    & NewCptalone.Price & "'," & vbCrLf
-                str &= "'" & NewCptalone.Money & "','" _
-                    & NewCptalone.Dty & "','" _
-                    & NewCptalone.Groupb & "'," & vbCrLf
-                str &= "'" & NewCptalone.Reason & "','" _
-                    & NewCptalone.Responsible & "','" _
-                    & NewCptalone.Materials & "'," & vbCrLf
-                str &= "'" & NewCptalone.MaterialNum & "','" _
-                    & NewCptalone.MtlPrice & "','" _
-                    & NewCptalone.Stainmoney & "'," & vbCrLf
-                str &= "'" & NewCptalone.MaterialsMoney & "','" _
-                    & NewCptalone.Mpl & "','" _
-                    & NewCptalone.MplMoney & "'," & vbCrLf
-                str &= "'" & NewCptalone.CreatePsn & "','" & NewCptalone.EngNum & "'" & vbCrLf
+                str &= "@StartDate,@Customer,@CptaloneNum," & vbCrLf
+                str &= "@WPX_Name,@Number,@Price," & vbCrLf
+                str &= "@Money,@Dty,@Groupb," & vbCrLf
+                str &= "@Reason,@Responsible,@Materials," & vbCrLf
+                str &= "@MaterialNum,@MtlPrice,@Stainmoney," & vbCrLf
+                str &= "@MaterialsMoney,@Mpl,@MplMoney," & vbCrLf
+                str &= "@CreatePsn,@EngNum" & vbCrLf
                 str &= ") end" & vbCrLf
-                If GGL.ExcQSQL(str) > 0 Then
+                If GGL.ExcQSQL(str, New SqlParameter("@StartDate", NewCptalone.StartDate & ""), New SqlParameter("@Customer", NewCptalone.Customer & ""), New SqlParameter("@CptaloneNum", NewCptalone.CptaloneNum & ""), _
+                    New SqlParameter("@WPX_Name", NewCptalone.WPX_Name & ""), New SqlParameter("@Number", NewCptalone.Number & ""), New SqlParameter("@Price", NewCptalone.Price & ""), _
+                    New SqlParameter("@Money", NewCptalone.Money & ""), New SqlParameter("@Dty", NewCptalone.Dty & ""), New SqlParameter("@Groupb", NewCptalone.Groupb & ""), _
+                    New SqlParameter("@Reason", NewCptalone.Reason & ""), New SqlParameter("@Responsible", NewCptalone.Responsible & ""), New SqlParameter("@Materials", NewCptalone.Materials & ""), _
+                    New SqlParameter("@MaterialNum", NewCptalone.MaterialNum & ""), New SqlParameter("@MtlPrice", NewCptalone.MtlPrice & ""), New SqlParameter("@Stainmoney", NewCptalone.Stainmoney & ""), _
+                    New SqlParameter("@MaterialsMoney", NewCptalone.MaterialsMoney & ""), New SqlParameter("@Mpl", NewCptalone.Mpl & ""), New SqlParameter("@MplMoney", NewCptalone.MplMoney & ""), _
+                    New SqlParameter("@CreatePsn", NewCptalone.CreatePsn & ""), New SqlParameter("@EngNum", NewCptalone.EngNum & "")) > 0 Then
                     MsgBox("保存成功", MsgBoxStyle.Information, GGL.Company)
                     NewCptalone.bln = True
 
@@ -84,22 +66,22 @@ Partial Public Class HZStore
             ByVal DnumA As String) As Boolean
             If DTab Is Nothing Then Exit Function
             Dim str As String = ""
-            For Each RowX As DataRow In DTab.Rows
-                str &= "if exists (SELECT * FROM [TabMtlt] where Id='" & RowX("Id").ToString & "')" & vbCrLf
+            Dim Parms As New List(Of SqlParameter) From {New SqlParameter("@WPX_ID", WPX_ID & ""), New SqlParameter("@wpx_name", wpx_name & ""), _
+                New SqlParameter("@DnumA", DnumA & ""), New SqlParameter("@uaser", uaser & "")}
+            For k As Integer = 0 To DTab.Rows.Count - 1
+                Dim RowX As DataRow = DTab.Rows(k)
+                For Each Col As String In {"Id", "StartDate", "EngNum", "Dnum", "Number", "NumY", "Mark"}
+                    Parms.Add(New SqlParameter("@" & Col & k, RowX(Col).ToString))
+                Next
+                str &= "if exists (SELECT * FROM [TabMtlt] where Id=@Id" & k & ")" & vbCrLf
                 str &= "begin" & vbCrLf
                 str &= "UPDATE [TabMtlt]" & vbCrLf
                 str &= "SET " & vbCrLf
-                str &= "[StartDate]='" & RowX("StartDate").ToString & "',[EngNum]='" _
-                    & RowX("EngNum").ToString & "',[WPX_id]='" _
-                    & WPX_ID & "', " & vbCrLf
-                str &= "[WPX_Name]='" & wpx_name & "', [Dnum]='" _
-                    & RowX("Dnum").ToString & "', [DnumA]='" _
-                    & DnumA & "', " & vbCrLf
-                str &= "[Number]='" & RowX("Number").ToString & "', [NumY]='" _
-                    & RowX("NumY").ToString & "', [Mark]='" _
-                    & RowX("Mark").ToString & "', " & vbCrLf
-                str &= "[CreatePsn]='" & uaser & "'" & vbCrLf
-                str &= "WHERE [id]='" & RowX("id").ToString & "'" & vbCrLf
+                str &= "[StartDate]=@StartDate" & k & ",[EngNum]=@EngNum" & k & ",[WPX_id]=@WPX_ID, " & vbCrLf
+                str &= "[WPX_Name]=@wpx_name, [Dnum]=@Dnum" & k & ", [DnumA]=@DnumA, " & vbCrLf
+                str &= "[Number]=@Number" & k & ", [NumY]=@NumY" & k & ", [Mark]=@Mark" & k & ", " & vbCrLf
+                str &= "[CreatePsn]=@uaser" & vbCrLf
+                str &= "WHERE [id]=@Id" & k & vbCrLf
                 str &= "end else begin " & vbCrLf
                 str &= "INSERT INTO [TabMtlt]" & vbCrLf
                 str &= "(" & vbCrLf
@@ -108,19 +90,13 @@ Partial Public Class HZStore
                 str &= "[Number], [NumY], [Mark]," & vbCrLf
                 str &= "[CreatePsn])" & vbCrLf
                 str &= "VALUES(" & vbCrLf
-                str &= "'" & RowX("StartDate").ToString & "','" _
-                    & RowX("EngNum").ToString & "','" _
-                    & WPX_ID & "'," & vbCrLf
-                str &= "'" & wpx_name & "','" _
-                    & RowX("Dnum").ToString & "','" _
-                    & DnumA & "'," & vbCrLf
-                str &= "'" & RowX("Number").ToString & "','" _
-                    & RowX("NumY").ToString & "','" _
-                    & RowX("Mark").ToString & "'," & vbCrLf
-                str &= "'" & uaser & "'" & vbCrLf
+                str &= "@StartDate" & k & ",@EngNum" & k & ",@WPX_ID," & vbCrLf
+                str &= "@wpx_name,@Dnum" & k & ",@DnumA," & vbCrLf
+                str &= "@Number" & k & ",@NumY" & k & ",@Mark" & k & "," & vbCrLf
+                str &= "@uaser" & vbCrLf
                 str &= ") end;" & vbCrLf
             Next
-            If GGL.ExcQSQL(str) > 0 Then
+            If GGL.ExcQSQL(str, Parms.ToArray) > 0 Then
                 Return True
             Else
                 Return False
@@ -137,18 +113,14 @@ Partial Public Class HZStore
             ByVal CreatePsn As String, _
             ByVal Dnum As String) As Boolean
             Dim str As String = ""
-            str &= "if exists (SELECT * FROM [TabMpt] where Dnum='" & Dnum & "')" & vbCrLf
+            str &= "if exists (SELECT * FROM [TabMpt] where Dnum=@Dnum)" & vbCrLf
             str &= "begin" & vbCrLf
             str &= "UPDATE [TabMpt]" & vbCrLf
             str &= "SET " & vbCrLf
-            str &= "[StartDate]='" & StartDate & "',[EngNum]='" _
-                & EngNum & "',[WPX_id]='" _
-                & WPX_id & "', " & vbCrLf
-            str &= "[WPX_Name]='" & WPX_Name & "', [Number]='" _
-                & Number & "', [NumY]='" _
-                & NumY & "', " & vbCrLf
-            str &= "[CreatePsn]='" & CreatePsn & "', [Dnum]='" & Dnum & "'" & vbCrLf
-            str &= "WHERE [Dnum]='" & Dnum & "'" & vbCrLf
+            str &= "[StartDate]=@StartDate,[EngNum]=@EngNum,[WPX_id]=@WPX_id, " & vbCrLf
+            str &= "[WPX_Name]=@WPX_Name, [Number]=@Number, [NumY]=@NumY, " & vbCrLf
+            str &= "[CreatePsn]=@CreatePsn, [Dnum]=@Dnum" & vbCrLf
+            str &= "WHERE [Dnum]=@Dnum" & vbCrLf
             str &= "end else begin " & vbCrLf
             str &= "INSERT INTO [TabMpt]" & vbCrLf
             str &= "(" & vbCrLf
@@ -157,15 +129,13 @@ Partial Public Class HZStore
             str &= "[CreatePsn],Dnum" & vbCrLf
             str &= ")" & vbCrLf
             str &= "VALUES(" & vbCrLf
-            str &= "'" & StartDate & "','" _
-                & EngNum & "','" _
-                & WPX_id & "'," & vbCrLf
-            str &= "'" & WPX_Name & "','" _
-                & Number & "','" _
-                & NumY & "'," & vbCrLf
-            str &= "'" & CreatePsn & "','" & Dnum & "'" & vbCrLf
+            str &= "@StartDate,@EngNum,@WPX_id," & vbCrLf
+            str &= "@WPX_Name,@Number,@NumY," & vbCrLf
+            str &= "@CreatePsn,@Dnum" & vbCrLf
             str &= ") end;" & vbCrLf
-            If GGL.ExcQSQL(str) > 0 Then
+            If GGL.ExcQSQL(str, New SqlParameter("@StartDate", StartDate & ""), New SqlParameter("@EngNum", EngNum & ""), New SqlParameter("@WPX_id", WPX_id & ""), _
+                New SqlParameter("@WPX_Name", WPX_Name & ""), New SqlParameter("@Number", Number & ""), New SqlParameter("@NumY", NumY & ""), _
+                New SqlParameter("@CreatePsn", CreatePsn & ""), New SqlParameter("@Dnum", Dnum & "")) > 0 Then
                 Return True
             Else
                 Return False
@@ -183,18 +153,14 @@ Partial Public Class HZStore
             ByVal user As String) As Boolean
 
             Dim str As String = ""
-            str &= "if exists (SELECT * FROM [TabSalessingle] where Num='" & Num & "')" & vbCrLf
+            str &= "if exists (SELECT * FROM [TabSalessingle] where Num=@Num)" & vbCrLf
             str &= "begin" & vbCrLf
             str &= "UPDATE [TabSalessingle]" & vbCrLf
             str &= "SET " & vbCrLf
-            str &= "[Customer]='" & Customer & "',[StartDate]='" _
-                & StartDate & "',[ATTN]='" _
-                & ATTN & "'," & vbCrLf
-            str &= "[DeliveryStaff]='" & DeliveryStaff & "',[BillingStaff]='" _
-                & BillingStaff & "',[Statistician]='" _
-                & Statistician & "'," & vbCrLf
-            str &= "[CreatePsn]='" & user & "'" & vbCrLf
-            str &= "WHERE [Num]='" & Num & "'" & vbCrLf
+            str &= "[Customer]=@Customer,[StartDate]=@StartDate,[ATTN]=@ATTN," & vbCrLf
+            str &= "[DeliveryStaff]=@DeliveryStaff,[BillingStaff]=@BillingStaff,[Statistician]=@Statistician," & vbCrLf
+            str &= "[CreatePsn]=@user" & vbCrLf
+            str &= "WHERE [Num]=@Num" & vbCrLf
             str &= "end else begin " & vbCrLf
             str &= "INSERT INTO [TabSalessingle]" & vbCrLf
             str &= "(" & vbCrLf
@@ -203,15 +169,13 @@ Partial Public Class HZStore
             str &= "[Statistician], [CreatePsn]" & vbCrLf
             str &= ")" & vbCrLf
             str &= "VALUES(" & vbCrLf
-            str &= "'" & Num & "','" _
-                & Customer & "','" _
-                & StartDate & "'," & vbCrLf
-            str &= "'" & ATTN & "','" _
-                & DeliveryStaff & "','" _
-                & BillingStaff & "'," & vbCrLf
-            str &= "'" & Statistician & "','" & user & "'" & vbCrLf
+            str &= "@Num,@Customer,@StartDate," & vbCrLf
+            str &= "@ATTN,@DeliveryStaff,@BillingStaff," & vbCrLf
+            str &= "@Statistician,@user" & vbCrLf
             str &= ") end;" & vbCrLf
-            If GGL.ExcQSQL(str) > 0 Then
+            If GGL.ExcQSQL(str, New SqlParameter("@Num", Num & ""), New SqlParameter("@Customer", Customer & ""), New SqlParameter("@StartDate", StartDate & ""), _
+                New SqlParameter("@ATTN", ATTN & ""), New SqlParameter("@DeliveryStaff", DeliveryStaff & ""), New SqlParameter("@BillingStaff", BillingStaff & ""), _
+                New SqlParameter("@Statistician", Statistician & ""), New SqlParameter("@user", user & "")) > 0 Then
                 Return True
             Else
                 Return False
@@ -221,24 +185,22 @@ Partial Public Class HZStore
         Function SaveSalesDetail(ByVal DTab As DataTable, ByVal Num As String) As Boolean
             If DTab Is Nothing Then Exit Function
             Dim str As String = ""
-            For Each RowX As DataRow In DTab.Rows
-                str &= "if exists (SELECT * FROM [TabSalesDetail] where Id='" & RowX("Id").ToString & "')" & vbCrLf
+            Dim Parms As New List(Of SqlParameter) From {New SqlParameter("@Num", Num & "")}
+            For k As Integer = 0 To DTab.Rows.Count - 1
+                Dim RowX As DataRow = DTab.Rows(k)
+                For Each Col As String In {"Id", "EngNum", "SalesOrder", "WPX_Name", "dw", "Number", "Price", "Money", "PriceType", "Sore", "Mark"}
+                    Parms.Add(New SqlParameter("@" & Col & k, RowX(Col).ToString))
+                Next
+                str &= "if exists (SELECT * FROM [TabSalesDetail] where Id=@Id" & k & ")" & vbCrLf
                 str &= "begin" & vbCrLf
                 str &= "UPDATE [TabSalesDetail]" & vbCrLf
                 str &= "SET " & vbCrLf
-                str &= "[Num]='" & Num & "', [EngNum]='" _
-                    & RowX("EngNum").ToString & "'," & vbCrLf
-                str &= "[SalesOrder]='" & RowX("SalesOrder").ToString & "', [WPX_Name]='" _
-                    & RowX("WPX_Name").ToString & "', [dw]='" _
-                    & RowX("dw").ToString & "', " & vbCrLf
-                str &= "[Number]='" & RowX("Number").ToString & "', [Price]='" _
-                    & RowX("Price").ToString & "', [Money]='" _
-                    & RowX("Money").ToString & "', " & vbCrLf
-                str &= "[PriceType]='" & RowX("PriceType").ToString & "', [Sore]='" _
-                    & RowX("Sore").ToString & "', [Mark]='" _
-                    & RowX("Mark").ToString & "'," & vbCrLf
+                str &= "[Num]=@Num, [EngNum]=@EngNum" & k & "," & vbCrLf
+                str &= "[SalesOrder]=@SalesOrder" & k & ", [WPX_Name]=@WPX_Name" & k & ", [dw]=@dw" & k & ", " & vbCrLf
+                str &= "[Number]=@Number" & k & ", [Price]=@Price" & k & ", [Money]=@Money" & k & ", " & vbCrLf
+                str &= "[PriceType]=@PriceType" & k & ", [Sore]=@Sore" & k & ", [Mark]=@Mark" & k & "," & vbCrLf
                 str &= "[CreatePsn]=null" & vbCrLf
-                str &= "WHERE [id]='" & RowX("id").ToString & "'" & vbCrLf
+                str &= "WHERE [id]=@Id" & k & vbCrLf
                 str &= "end else begin " & vbCrLf
                 str &= "INSERT INTO [TabSalesDetail]" & vbCrLf
                 str &= "(" & vbCrLf
@@ -249,21 +211,14 @@ Partial Public Class HZStore
                 str &= "[CreatePsn]" & vbCrLf
                 str &= ")" & vbCrLf
                 str &= "VALUES(" & vbCrLf
-                str &= "'" & Num & "','" _
-                    & RowX("EngNum").ToString & "'," & vbCrLf
-                str &= "'" & RowX("SalesOrder").ToString & "','" _
-                    & RowX("WPX_Name").ToString & "','" _
-                    & RowX("dw").ToString & "'," & vbCrLf
-                str &= "'" & RowX("Number").ToString & "','" _
-                    & RowX("Price").ToString & "','" _
-                    & RowX("Money").ToString & "'," & vbCrLf
-                str &= "'" & RowX("PriceType").ToString & "','" _
-                    & RowX("Sore").ToString & "','" _
-                    & RowX("Mark").ToString & "'," & vbCrLf
+                str &= "@Num,@EngNum" & k & "," & vbCrLf
+                str &= "@SalesOrder" & k & ",@WPX_Name" & k & ",@dw" & k & "," & vbCrLf
+                str &= "@Number" & k & ",@Price" & k & ",@Money" & k & "," & vbCrLf
+                str &= "@PriceType" & k & ",@Sore" & k & ",@Mark" & k & "," & vbCrLf
                 str &= "null" & vbCrLf
                 str &= ") end;" & vbCrLf
             Next
-            If GGL.ExcQSQL(str) > 0 Then
+            If GGL.ExcQSQL(str, Parms.ToArray) > 0 Then
                 Return True
             Else
                 Return False
@@ -329,10 +284,10 @@ Partial Public Class HZStore
             sql &= " group by wpx_id  ) b " & vbCrLf
             sql &= " on a.wpx_id=b.wpx_id ) c on a.wpx_id =c.wpx_id " & vbCrLf
             sql &= " where  a.SG_ID in  (select distinct SG_ID from VTabSGDJ " & vbCrLf
-            sql &= " where SG_GID='" & Key & "' and SH_title='已审核') " & vbCrLf
+            sql &= " where SG_GID=@Key and SH_title='已审核') " & vbCrLf
             sql &= " group by a.wpx_id,b.wpx_name ,b.WPX_TM,b.WPX_GG ,a.SGM_HPrice,b.dw,b.WPX_YS, c.CCCun_Number " & vbCrLf
             sql &= ""
-            Dim DtalDJs As DataTable = dataset(sql).Tables(0)
+            Dim DtalDJs As DataTable = dataset(sql, New SqlParameter("@Key", Key & "")).Tables(0)
             Return DtalDJs
         End Function
 

@@ -97,7 +97,7 @@ Public Class RecordsTests
 
     Private Shared Function Drill(ByVal num As String, ByVal start As String, ByVal money As String) As HZStore.Cptalone
         Dim c As New HZStore.Cptalone
-        c.CptaloneNum = num : c.StartDate = start : c.Customer = "客户A" : c.EngNum = "E9" : c.WPX_Name = "钻头"
+        c.CptaloneNum = num : c.StartDate = start : c.Customer = "O'Brien 五金" : c.EngNum = "E9" : c.WPX_Name = "钻头"
         c.Number = "10" : c.Price = "1.5" : c.Money = money : c.Reason = "断裂" : c.Responsible = "赵六" : c.CreatePsn = "admin"
         Return c
     End Function
@@ -110,7 +110,7 @@ Public Class RecordsTests
         Assert.True(c.bln)
         c = Drill("R7D1", Y & "-06-02", "16")
         Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() c.SaveCptalone(c)))
-        Assert.Equal({"R7D1|客户A|钻头|16|断裂|admin"}, Cells(Db.Table("select * from TabCptalone where CptaloneNum='R7D1'"), "CptaloneNum", "Customer", "WPX_Name", "Money", "Reason", "CreatePsn"))
+        Assert.Equal({"R7D1|O'Brien 五金|钻头|16|断裂|admin"}, Cells(Db.Table("select * from TabCptalone where CptaloneNum='R7D1'"), "CptaloneNum", "Customer", "WPX_Name", "Money", "Reason", "CreatePsn"))
         Assert.Equal(New Date(Now.Year, 6, 2), Db.Table("select StartDate from TabCptalone where CptaloneNum='R7D1'").Rows(0)(0))
     End Sub
 
@@ -123,15 +123,15 @@ Public Class RecordsTests
         For Each c In {"Id", "StartDate", "EngNum", "Dnum", "Number", "NumY", "Mark"}
             t.Columns.Add(c)
         Next
-        t.Rows.Add(id, Y & "-07-02", "E1", "L1", "6", "2", "补领")
+        t.Rows.Add(id, Y & "-07-02", "E1", "L1", "6", "2", "Li's 补领")
         t.Rows.Add("", Y & "-07-03", "E2", "L2", "3.5", "0", "")
         Dim m As New HZStore.Mtlt
         Assert.True(Quiet(Function() m.SaveMtlt(t, "admin", "M7", "铜线", "R7A")))
-        Assert.Equal({"E1|L1|M7|铜线|6|补领|admin", "E2|L2|M7|铜线|3.5||admin"},
+        Assert.Equal({"E1|L1|M7|铜线|6|Li's 补领|admin", "E2|L2|M7|铜线|3.5||admin"},
                      Cells(Db.Table("select * from TabMtlt where DnumA='R7A' order by Dnum"), "EngNum", "Dnum", "WPX_ID", "WPX_Name", "Number", "Mark", "CreatePsn"))
         Assert.True(Quiet(Function() m.SaveMpt(Y & "-07-02", "E1", "M7", "铜线", "9", "1", "admin", "R7A")))
-        Assert.True(Quiet(Function() m.SaveMpt(Y & "-07-02", "E1", "M7", "铜线", "12", "2", "admin", "R7A")))
-        Assert.Equal({"E1|M7|12|2"}, Cells(Db.Table("select * from TabMpt where Dnum='R7A'"), "EngNum", "WPX_ID", "Number", "NumY"))
+        Assert.True(Quiet(Function() m.SaveMpt(Y & "-07-02", "E1", "M7", "6' 铜线", "12", "2", "admin", "R7A")))
+        Assert.Equal({"E1|M7|6' 铜线|12|2"}, Cells(Db.Table("select * from TabMpt where Dnum='R7A'"), "EngNum", "WPX_ID", "WPX_Name", "Number", "NumY"))
     End Sub
 
     <Fact>
@@ -139,8 +139,8 @@ Public Class RecordsTests
         Db.Exec("delete from TabSalessingle where Num='R7SO'; delete from TabSalesDetail where Num='R7SO'")
         Dim s As New HZStore.Sales
         Assert.True(Quiet(Function() s.SaveSalesSingle("R7SO", "客户A", Y & "-08-01", "钱七", "孙八", "周九", "吴十", "admin")))
-        Assert.True(Quiet(Function() s.SaveSalesSingle("R7SO", "客户B", Y & "-08-02", "钱七", "孙八", "周九", "吴十", "admin2")))
-        Assert.Equal({"客户B|admin2"}, Cells(Db.Table("select * from TabSalessingle where Num='R7SO'"), "Customer", "CreatePsn"))
+        Assert.True(Quiet(Function() s.SaveSalesSingle("R7SO", "O'Brien 五金", Y & "-08-02", "钱七", "孙八", "周九", "吴十", "admin2")))
+        Assert.Equal({"O'Brien 五金|admin2"}, Cells(Db.Table("select * from TabSalessingle where Num='R7SO'"), "Customer", "CreatePsn"))
         Db.Exec("insert into TabSalesDetail (Num,EngNum,WPX_Name,Number) values ('R7SO','E1','旧','1')")
         Dim id = Db.Table("select Id from TabSalesDetail where Num='R7SO'").Rows(0)(0).ToString
         Dim t As New DataTable
@@ -148,9 +148,9 @@ Public Class RecordsTests
             t.Columns.Add(c)
         Next
         t.Rows.Add(id, "E1", "PO1", "机箱", "台", "2", "100", "200", "不含税", "A", "")
-        t.Rows.Add("", "E2", "PO2", "机柜", "台", "1", "300", "300", "含税", "B", "急")
+        t.Rows.Add("", "E2", "PO2", "6' 网线", "条", "1", "300", "300", "含税", "B", "急")
         Assert.True(Quiet(Function() s.SaveSalesDetail(t, "R7SO")))
-        Assert.Equal({"E1|PO1|机箱|2|200|不含税", "E2|PO2|机柜|1|300|含税"},
+        Assert.Equal({"E1|PO1|机箱|2|200|不含税", "E2|PO2|6' 网线|1|300|含税"},
                      Cells(Db.Table("select * from TabSalesDetail where Num='R7SO' order by EngNum"), "EngNum", "SalesOrder", "WPX_Name", "Number", "Money", "PriceType"))
     End Sub
 

@@ -130,6 +130,8 @@ Public Class WarehouseTests
         Assert.Equal({"False", "钢板  2mm 灰 ", "张"}, {steel("主料"), steel("fullName"), steel("dw")})
         Assert.Equal({10D, 25D}, {CDec(steel("SGM_HNumber")), CDec(steel("AllMoney"))})
         Assert.Equal({3D, 5D}, {CDec(Row(t, "WPX_ID", "YL00000012")("SGM_HNumber")), CDec(Row(t, "WPX_ID", "YL00000012")("kcun"))})
+        Assert.Empty(MsgBoxes.Capture(Sub() t = W.CCCDTab("GC'01")))
+        Assert.Empty(t.Rows)
         Dim rrr = Row(W.CCCRRR(), "WPX_ID", "YL00000012")
         Assert.Equal({"GC01", "5", "0"}, {rrr("GC_ID").ToString, rrr("CCR_Number").ToString, rrr("CCC_Number").ToString})
     End Sub
