@@ -198,7 +198,16 @@ Partial Public Class HZStore
                 End If
 
                 Dim Sql As String = ""
+                Dim Parms As New List(Of SqlParameter)
                 For Each row As DataRow In DTab.GetChanges.Rows
+                    ' A deleted row takes the order's quote for that department away.
+                    If row.RowState = DataRowState.Deleted Then
+                        Dim k As Integer = Parms.Count
+                        Sql += "DELETE FROM [TabDptQuote] WHERE [EngNum]=@EngNum" & k & " and [Dpt]=@Dpt" & k & ";" & vbCrLf
+                        Parms.Add(New SqlParameter("@EngNum" & k, row("EngNum", DataRowVersion.Original).ToString))
+                        Parms.Add(New SqlParameter("@Dpt" & k, row("DP_Name", DataRowVersion.Original).ToString))
+                        Continue For
+                    End If
                     Dim CodTab As String = "SELECT [EngNum],[WPX_Name],[Dpt] FROM [TabDptQuote]" & vbCrLf & _
                              "where [EngNum]='" & Replace(AddEngNum, "'", "''") & "'and [Dpt]='" & row("DP_Name").ToString.Replace("'", "''") & "'" & vbCrLf
                     If GGL.ExcScalar(CodTab) <> Nothing Then
@@ -253,7 +262,7 @@ Partial Public Class HZStore
 
                 Next
 
-                If GGL.ExcQSQL(Sql) <> 0 Then
+                If GGL.ExcQSQL(Sql, Parms.ToArray) <> 0 Then
                     MsgBox("保存成功", vbInformation, GGL.Company)
                     DTab.AcceptChanges()
                 Else
@@ -313,7 +322,16 @@ Partial Public Class HZStore
                 End If
 
                 Dim Sql As String = ""
+                Dim Parms As New List(Of SqlParameter)
                 For Each row As DataRow In DTab.GetChanges.Rows
+                    ' A deleted row takes the order's quote for that department away.
+                    If row.RowState = DataRowState.Deleted Then
+                        Dim k As Integer = Parms.Count
+                        Sql += "DELETE FROM [TabDptQuoteWorkers] WHERE [EngNum]=@EngNum" & k & " and [Dpt]=@Dpt" & k & ";" & vbCrLf
+                        Parms.Add(New SqlParameter("@EngNum" & k, row("EngNum", DataRowVersion.Original).ToString))
+                        Parms.Add(New SqlParameter("@Dpt" & k, row("DP_Name", DataRowVersion.Original).ToString))
+                        Continue For
+                    End If
                     Sql += "if exists(SELECT [EngNum],[WPX_Name],[Dpt] FROM " & vbCrLf
                     Sql += "[TabDptQuoteWorkers] where [EngNum]='" & Replace(AddEngNum, "'", "''") & "'and [Dpt]='" & row("DP_Name").ToString.Replace("'", "''") & "') " & vbCrLf
                     Sql += "begin " & vbCrLf
@@ -340,7 +358,7 @@ Partial Public Class HZStore
                     Sql += "end ;" & vbCrLf
                 Next
 
-                If GGL.ExcQSQL(Sql) <> 0 Then
+                If GGL.ExcQSQL(Sql, Parms.ToArray) <> 0 Then
                     MsgBox("保存成功", vbInformation, GGL.Company)
                     DTab.AcceptChanges()
                 Else

@@ -14,9 +14,18 @@ Partial Public Class HZStore
                 If Tab.GetChanges Is Nothing Then Exit Sub
 
                 Dim SQL As String = ""
+                Dim Parms As New List(Of SqlParameter)
 
                 Dim Row As DataRow
                 For Each Row In Tab.GetChanges.Rows
+                    ' A deleted row takes the order's quote for that department away; the price list keeps its price.
+                    If Row.RowState = DataRowState.Deleted Then
+                        Dim k As Integer = Parms.Count
+                        SQL += "DELETE FROM [TabDptQuote] WHERE [EngNum]=@EngNum" & k & " and [Dpt]=@Dpt" & k & ";" & vbCrLf
+                        Parms.Add(New SqlParameter("@EngNum" & k, Row("EngNum", DataRowVersion.Original).ToString))
+                        Parms.Add(New SqlParameter("@Dpt" & k, Row("DP_Name", DataRowVersion.Original).ToString))
+                        Continue For
+                    End If
                     Dim sqlStr As String = "SELECT [EngNum],[WPX_Name],[Dpt] FROM [TabDptQuote]" & vbCrLf
                     sqlStr += "where [EngNum]='" & Replace(EngNum, "'", "''") & "'and [Dpt]='" & Row("DP_Name").ToString.Replace("'", "''") & "'" & vbCrLf
 
@@ -62,7 +71,7 @@ Partial Public Class HZStore
                     SQL += ") end ;" & vbCrLf
                 Next
                 ' All statements for all changed rows go to the server as one batch.
-                If GGL.ExcQSQL(SQL) <> Nothing Then
+                If GGL.ExcQSQL(SQL, Parms.ToArray) <> Nothing Then
 
                     MsgBox("保存成功", 64, GGL.Company)
                     ' Changes are accepted only on success. After a failure or exception the edits

@@ -215,6 +215,9 @@ Public Class ProductionTests
         Assert.Equal("admin", p.Rows(1)("CreatePsn"))
         Assert.Equal(0.1D, CDec(p.Rows(0)("B_Price")))
         Assert.Equal(0.4D, CDec(f.DptQuote("P6-Q1").Select("DP_Name='印刷'")(0)("B_Price")))
+        t.Select("DP_Name='丝印'")(0).Delete()
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() f.SaveQuote(t, "P6-Q1", "admin")))
+        Assert.Equal({"印刷"}, Quotes().Rows.Cast(Of DataRow).Select(Function(x) x("Dpt")))
     End Sub
 
     <Fact>
@@ -239,6 +242,10 @@ Public Class ProductionTests
         Dim p As DataTable = Prices()
         Assert.Equal(200D, CDec(p.Rows(0)("B_Money")))
         Assert.Equal(0.5D, CDec(p.Rows(1)("B_Price")))
+        t.Select("DP_Name='印刷'")(0).Delete()
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() f.SaveQuote(g, "P6-Q1", "lisi")))
+        Assert.Equal({"丝印"}, Quotes().Rows.Cast(Of DataRow).Select(Function(x) x("Dpt")))
+        Assert.Equal(2, Prices().Rows.Count)
     End Sub
 
     <Fact>
@@ -265,6 +272,9 @@ Public Class ProductionTests
         Assert.Equal(0.25D, CDec(q.Rows(1)("B_Price")))
         Assert.Equal("计件", q.Rows(1)("Mark"))
         Assert.True(IsDBNull(q.Rows(1)("CreatePsn")))
+        r.Delete()
+        Assert.Equal({"保存成功"}, MsgBoxes.Capture(Sub() f.SaveQuoteG(t, "P6-Q1", "admin")))
+        Assert.Equal({"丝印"}, Db.Table("select Dpt from TabDptQuoteWorkers").Rows.Cast(Of DataRow).Select(Function(x) x("Dpt")))
     End Sub
 
     <Fact>
