@@ -220,9 +220,9 @@ Partial Public Class HZStore
         End Sub
         Public Function CGDM(ByVal key As String) As DataTable
             Dim sql As String = " Select distinct c.SG_GID,b.wpx_id,replace(isnull(b.wpx_name,''),' ','') +'  '+replace(isnull(b.WPX_GG,''),' ','') +' '+ replace(isnull(b.WPX_YS,''),' ','') +' '+replace(isnull(b.WPX_TM,''),' ','') as fullName,"
-            sql = sql & "  b.dw,cast(sum(a.SGM_HNumber) as varchar) as HNumber ,a.SGM_HPrice,a.SGM_HNumber * a.SGM_HPrice as AllMoney from VTabSGM a inner join  TabWP b on a.wpx_id=b.wpx_id "
+            sql = sql & "  b.dw,cast(sum(a.SGM_HNumber) as varchar) as HNumber ,a.SGM_HPrice,sum(a.SGM_HNumber) * a.SGM_HPrice as AllMoney from VTabSGM a inner join  TabWP b on a.wpx_id=b.wpx_id "
             sql = sql & " inner join VTabSGDJ c on a.SG_ID=c.SG_ID where c.SG_ID='" & Replace(key, "'", "''") & "' "
-            sql = sql & " group by c.SG_GID,b.dw,b.wpx_name ,b.WPX_TM,b.WPX_GG,b.WPX_YS,a.SGM_HPrice,a.SGM_HNumber,b.wpx_id "
+            sql = sql & " group by c.SG_GID,b.dw,b.wpx_name ,b.WPX_TM,b.WPX_GG,b.WPX_YS,a.SGM_HPrice,b.wpx_id "
             Dim dt As DataTable = GGL.dataset(sql).Tables(0)
             Return dt
         End Function

@@ -174,10 +174,11 @@ Public Class WarehouseTests
 
     <Fact>
     Public Sub PurchasingLinesShowRequisitionAndPurchases()
+        Db.Exec("insert into VTabSGM (fDateKey, SGM_ID, SG_ID, WPX_ID, WPX_FullName, dw, SGM_Number, SGM_HNumber, SGM_Price, SGM_HPrice) values (@p0, 'SG1-2', 'SG1', 'YL00000007', '', '', 8, 8, 2.5, 2.5)", Y)
         Dim cg = W.CGDM("SG1")
         Dim steel = Row(cg, "wpx_id", "YL00000007")
         Assert.Equal({"GC01", "钢板  2mm 灰 ", "张"}, {steel("SG_GID").ToString.Trim, steel("fullName"), steel("dw")})
-        Assert.Equal({8D, 20D}, {CDec(steel("HNumber")), CDec(steel("AllMoney"))})
+        Assert.Equal({16D, 40D}, {CDec(steel("HNumber")), CDec(steel("AllMoney"))})
         Assert.Equal(2, cg.Rows.Count)
         Dim bd = W.loadByDateWp(" order by WPX_ID", "2026-12-01", "2026-12-31")
         Assert.Equal({"2026-12-05|YL00000007|8|2.5|2.4", "|YL00000012|3|0.00|2.4"}, bd.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r("CGX_GetDate"), r("WPX_ID"), r("CGX_Number"), r("price"), r("CGX_Price"))))
