@@ -169,7 +169,7 @@ Partial Public Class HZStore
             sql = sql & " [PDMX_ID] [varchar](200) COLLATE Chinese_PRC_CI_AS NOT NULL," & vbCrLf
             sql = sql & " [PD_ID] [varchar] (50) COLLATE Chinese_PRC_CI_AS NULL , " & vbCrLf
             sql = sql & " [WPX_ID] [varchar] (50) COLLATE Chinese_PRC_CI_AS NULL ," & vbCrLf
-            sql = sql & " [WPX_Name] [varchar] (50) COLLATE Chinese_PRC_CI_AS NULL ," & vbCrLf
+            sql = sql & " [WPX_Name] [varchar] (500) COLLATE Chinese_PRC_CI_AS NULL ," & vbCrLf
             sql = sql & " [CCR_Count] [varchar] (50) COLLATE Chinese_PRC_CI_AS NULL ," & vbCrLf
             sql = sql & " [CCC_Count] [varchar] (50) COLLATE Chinese_PRC_CI_AS NULL ," & vbCrLf
             sql = sql & " [CCR_Number] [varchar] (50) COLLATE Chinese_PRC_CI_AS NULL ," & vbCrLf

@@ -308,9 +308,9 @@ Public Class Engine
     End Function
 
     ' datetime columns keep 'yyyy-MM-dd HH:mm:ss' text whatever form the value came in; bit columns keep 0/1 ('True' -> 1);
-    ' '' in an int, float or money column is 0, in a decimal or numeric column an error.
+    ' '' in an int, float or money column is 0, in a decimal or numeric column an error; text longer than its column, an error.
     Private Sub AddNormTriggers(ByVal o As TableOut)
-        Dim cond As New List(Of String), sets As New List(Of String), cols As New List(Of String), empty As New List(Of String)
+        Dim cond As New List(Of String), sets As New List(Of String), cols As New List(Of String), empty As New List(Of String), tooLong As New List(Of String)
         For Each c As String In o.DateCols
             Dim q As String = TSql.QI(c)
             cond.Add("NEW." & q & " COLLATE BINARY IS NOT tsql('dt', NEW." & q & ")")
@@ -334,9 +334,16 @@ Public Class Engine
             End If
             cols.Add(q)
         Next
+        For Each kv As KeyValuePair(Of String, TypeSp) In o.LenCols
+            Dim q As String = TSql.QI(kv.Key)
+            tooLong.Add("tsql('len', NEW." & q & ", " & TSql.Q(kv.Value.Name) & ") > " & kv.Value.P)
+            cols.Add(q)
+        Next
+        cond.AddRange(tooLong)
         If cols.Count = 0 Then Return
         Dim body As String = " WHEN " & String.Join(" OR ", cond) & " BEGIN "
         If empty.Count > 0 Then body &= "SELECT RAISE(ABORT, 'Error converting data type varchar to numeric.') WHERE " & String.Join(" OR ", empty) & "; "
+        If tooLong.Count > 0 Then body &= "SELECT RAISE(ABORT, 'String or binary data would be truncated.') WHERE " & String.Join(" OR ", tooLong) & "; "
         If sets.Count > 0 Then body &= "UPDATE " & TSql.QI(o.Name) & " SET " & String.Join(", ", sets) & " WHERE rowid = NEW.rowid; "
         body &= "END"
         Dim tmp As String = If(o.Temp, "TEMP ", "")

@@ -53,6 +53,7 @@ Public Class TableOut
     Public Name As String, Sql As String, Temp As Boolean
     Public Seed As Long = 1
     Public DateCols As New List(Of String), BitCols As New List(Of String), NumCols As New List(Of String), DecCols As New List(Of String)
+    Public LenCols As New Dictionary(Of String, TypeSp)   ' text columns of a set length
 End Class
 
 Public Class TSql
@@ -1111,6 +1112,7 @@ Public Class TSql
                     If decl = "TSQL_BIT_INT" Then o.BitCols.Add(cn)
                     If decl = "TSQL_INT" OrElse decl = "TSQL_FLOAT" OrElse decl.StartsWith("TSQL_MONEY") Then o.NumCols.Add(cn)
                     If decl.StartsWith("TSQL_DECIMAL") Then o.DecCols.Add(cn)
+                    If decl.StartsWith("TSQL_VARCHAR(") Then o.LenCols(cn) = ts
                 End If
                 If colPk Then pk = New List(Of String)({cn})
             End If

@@ -197,6 +197,7 @@ Public Class WarehouseTests
 
     <Fact>
     Public Sub StockCountPreviewsWritesAndStampsTheSlips()
+        Db.Exec("update TabWP set WPX_Name = '不锈钢内六角圆柱头螺丝', WPX_GG = 'M4x20 304 GB70.1', WPX_YS = '银色', WPX_TM = '6901234567892' where WPX_ID = 'YL00000012'")
         Assert.Equal("CKCK20261212000003", W.NotPbPD_IDWPX("YL00000007").Rows.Cast(Of DataRow).Single()("LL_ID"))
         Assert.Equal("10", W.NotPbPD_IDRWPX("YL00000007").Rows.Cast(Of DataRow).Single()("SH_Number"))
         Dim g As New UltraGrid
