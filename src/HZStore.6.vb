@@ -267,7 +267,7 @@ Partial Public Class HZStore
                 sql = sql & " select replace(isnull(dd.wpx_name,''),' ','')+' '+replace(isnull(dd.WPX_GG,''),' ','')+' '+ replace(isnull(dd.WPX_YS,''),' ','') +' '+replace(isnull(dd.WPX_TM,''),' ','')   " & vbCrLf
                 ' Closing equals opening plus in minus out, e.g. 100 + 40 − 25 = 75. Money is
                 ' worked out the same way.
-                sql = sql & "  as fullName,cast(pd_LastNumber as numeric) + cast(CCR_Number as numeric) - cast(CCC_Number as numeric) as PD_ThisNumber ,Pd_LastMoney +CCR_Money -CCC_Money as PD_ThisMoney , " & vbCrLf
+                sql = sql & "  as fullName,cast(pd_LastNumber as numeric(18,4)) + cast(CCR_Number as numeric(18,4)) - cast(CCC_Number as numeric(18,4)) as PD_ThisNumber ,Pd_LastMoney +CCR_Money -CCC_Money as PD_ThisMoney , " & vbCrLf
                 sql = sql & " bb.* ,'" & Replace(pdID, "'", "''") & "'as PDID ,newid() as  PDMX_ID ,'" & yaer & "' as fDateKey " & vbCrLf
                 ' The column order of this temp table must match the insert list further down,
                 ' position by position.
@@ -280,11 +280,11 @@ Partial Public Class HZStore
                 sql = sql & "  select distinct WPX_ID, sum(CCRCount)as CCRCount  ,CCCCount=0,sum(CCR_Number) as CCR_Number ,CCC_Number=0, " & vbCrLf
                 sql = sql & "  sum(ALLMoney) as CCR_Money , CCC_Money=0 , PD_LastNumber=0 , PD_LastMoney =0 " & vbCrLf
                 sql = sql & "  from ( " & vbCrLf
-                sql = sql & "  select distinct WPX_ID,COUNT (wpx_id) as CCRCount,sum(cast(SH_Number as numeric)) as CCR_Number,cast(SH_Price as money) as CCR_Price ," & vbCrLf
+                sql = sql & "  select distinct WPX_ID,COUNT (wpx_id) as CCRCount,sum(cast(SH_Number as numeric(18,4))) as CCR_Number,cast(SH_Price as money) as CCR_Price ," & vbCrLf
                 ' Money is computed per price group, e.g. 3 + 4 units at 2.5 give 7 × 2.5 = 17.5.
                 ' Different prices for the same material become separate groups that are summed
                 ' above.
-                sql = sql & " sum(cast(SH_Number as numeric)) * cast(SH_Price as money) as ALLMoney  from VTabCCRMXWPX a " & vbCrLf
+                sql = sql & " sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney  from VTabCCRMXWPX a " & vbCrLf
                 sql = sql & " inner join VTabCCRDJ b on a.CCR_ID=b.CCR_ID " & vbCrLf
                 ' Only approved slips without a PDID are counted. The UPDATE at the end stamps
                 ' exactly this set, so nothing is counted twice.
@@ -298,7 +298,7 @@ Partial Public Class HZStore
                 sql = sql & "  CCR_Money =0,sum(ALLMoney) as CCC_Money , PD_LastNumber=0 , PD_LastMoney=0 from " & vbCrLf
                 sql = sql & "  ( " & vbCrLf
                 sql = sql & " select distinct WPX_ID,count(wpx_id) as CCCCount , " & vbCrLf
-                sql = sql & " sum(cast(SH_Number as numeric)) as CCC_Number,cast(SH_Price as money) as CCC_Price ,sum(cast(SH_Number as numeric)) * cast(SH_Price as money) as ALLMoney " & vbCrLf
+                sql = sql & " sum(cast(SH_Number as numeric(18,4))) as CCC_Number,cast(SH_Price as money) as CCC_Price ,sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney " & vbCrLf
                 sql = sql & "  from VTabCCCMXWPX a " & vbCrLf
                 sql = sql & " inner join VTabCCCDJ b on a.CCC_ID=b.CCC_ID " & vbCrLf
                 sql = sql & "  where pdid is null and b.SH_Staus='已审核'" & vbCrLf
@@ -309,7 +309,7 @@ Partial Public Class HZStore
                 ' Opening values are the closing values of the newest TabPD row. This runs before
                 ' the new TabPD row is inserted, so it reads the previous count. With no earlier
                 ' count it returns no rows and the opening is zero.
-                sql = sql & "  cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
+                sql = sql & "  cast([PD_ThisNumber] as numeric(18,4)) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
                 sql = sql & "  ) cc " & vbCrLf
                 ' An inner join, so materials missing from TabWP are left out of the count.
                 sql = sql & "  group by cc.wpx_id ) bb inner join TabWP dd on bb.wpx_id=dd.wpx_id  " & vbCrLf

@@ -33,8 +33,8 @@ Partial Public Class HZStore
             sql = sql & "  select distinct WPX_ID, sum(CCRCount)as CCRCount  ,CCCCount=0,sum(CCR_Number) as CCR_Number ,CCC_Number=0, " & vbCrLf
             sql = sql & "  sum(ALLMoney) as CCR_Money , CCC_Money=0 , PD_LastNumber=0 , PD_LastMoney =0 " & vbCrLf
             sql = sql & "  from ( " & vbCrLf
-            sql = sql & "  select distinct WPX_ID,COUNT (wpx_id) as CCRCount,sum(cast(SH_Number as numeric)) as CCR_Number,cast(SH_Price as money) as CCR_Price ," & vbCrLf
-            sql = sql & " sum(cast(SH_Number as numeric)) * cast(SH_Price as money) as ALLMoney  from VTabCCRMXWPX a " & vbCrLf
+            sql = sql & "  select distinct WPX_ID,COUNT (wpx_id) as CCRCount,sum(cast(SH_Number as numeric(18,4))) as CCR_Number,cast(SH_Price as money) as CCR_Price ," & vbCrLf
+            sql = sql & " sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney  from VTabCCRMXWPX a " & vbCrLf
             sql = sql & " inner join VTabCCRDJ b on a.CCR_ID=b.CCR_ID " & vbCrLf
             sql = sql & " where pdid is null and b.SH_Staus='已审核'" & vbCrLf
             sql = sql & "  group by CCR_Number,WPX_ID,CCR_Price,SH_Price  ) a group by wpx_id " & vbCrLf
@@ -43,7 +43,7 @@ Partial Public Class HZStore
             sql = sql & "  CCR_Money =0,sum(ALLMoney) as CCC_Money , PD_LastNumber=0 , PD_LastMoney=0 from " & vbCrLf
             sql = sql & "  ( " & vbCrLf
             sql = sql & " select distinct WPX_ID,count(wpx_id) as CCCCount , " & vbCrLf
-            sql = sql & " sum(cast(SH_Number as numeric)) as CCC_Number,cast(SH_Price as money) as CCC_Price ,sum(cast(SH_Number as numeric)) * cast(SH_Price as money) as ALLMoney " & vbCrLf
+            sql = sql & " sum(cast(SH_Number as numeric(18,4))) as CCC_Number,cast(SH_Price as money) as CCC_Price ,sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney " & vbCrLf
             sql = sql & "  from VTabCCCMXWPX a " & vbCrLf
             sql = sql & " inner join VTabCCCDJ b on a.CCC_ID=b.CCC_ID " & vbCrLf
             sql = sql & "  where pdid is null and b.SH_Staus='已审核'" & vbCrLf
@@ -51,7 +51,7 @@ Partial Public Class HZStore
             sql = sql & " ) b group by wpx_id " & vbCrLf
             sql = sql & "  union all  " & vbCrLf
             sql = sql & "  SELECT  [WPX_ID], [CCR_Count]='0',[CCC_Count]='0',[CCR_Number]='0',[CCC_Number]='0',[CCR_Money]='0',[CCC_Money]='0', " & vbCrLf
-            sql = sql & "  cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
+            sql = sql & "  cast([PD_ThisNumber] as numeric(18,4)) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] where PD_ID=(select top 1 PD_ID from dbo.TabPD order by  pd_Datetime desc ) " & vbCrLf
             sql = sql & "  ) cc " & vbCrLf
             sql = sql & "  group by cc.wpx_id ) bb inner join TabWP dd on bb.wpx_id=dd.wpx_id  " & vbCrLf
             ' Totals each item over three sources. These are approved receipts with no PDID yet,
@@ -80,8 +80,8 @@ Partial Public Class HZStore
             sql = sql & "select distinct WPX_ID, sum(CCRCount)as CCRCount  ,CCCCount=0,sum(CCR_Number) as CCR_Number ,CCC_Number=0, " & vbCrLf
             sql = sql & "sum(ALLMoney) as CCR_Money , CCC_Money=0 , PD_LastNumber=0 , PD_LastMoney =0 " & vbCrLf
             sql = sql & " from ( " & vbCrLf
-            sql = sql & "select distinct WPX_ID,COUNT (wpx_id) as CCRCount,sum(cast(SH_Number as numeric)) as CCR_Number,cast(SH_Price as money) as CCR_Price ," & vbCrLf
-            sql = sql & "sum(cast(SH_Number as numeric)) * cast(SH_Price as money) as ALLMoney  from VTabCCRMXWPX a " & vbCrLf
+            sql = sql & "select distinct WPX_ID,COUNT (wpx_id) as CCRCount,sum(cast(SH_Number as numeric(18,4))) as CCR_Number,cast(SH_Price as money) as CCR_Price ," & vbCrLf
+            sql = sql & "sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney  from VTabCCRMXWPX a " & vbCrLf
             sql = sql & " inner join VTabCCRDJ b on a.CCR_ID=b.CCR_ID " & vbCrLf
             sql = sql & " where pdid is null and b.SH_Staus='已审核'" & vbCrLf
             ' Rows are grouped by price first, so ALLMoney is quantity times that price per group,
@@ -93,7 +93,7 @@ Partial Public Class HZStore
             sql = sql & " CCR_Money =0,sum(ALLMoney) as CCC_Money , PD_LastNumber=0 , PD_LastMoney=0 from " & vbCrLf
             sql = sql & " ( " & vbCrLf
             sql = sql & " select distinct WPX_ID,count(wpx_id) as CCCCount , " & vbCrLf
-            sql = sql & " sum(cast(SH_Number as numeric)) as CCC_Number,cast(SH_Price as money) as CCC_Price ,sum(cast(SH_Number as numeric)) * cast(SH_Price as money) as ALLMoney " & vbCrLf
+            sql = sql & " sum(cast(SH_Number as numeric(18,4))) as CCC_Number,cast(SH_Price as money) as CCC_Price ,sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney " & vbCrLf
             sql = sql & "  from VTabCCCMXWPX a " & vbCrLf
             sql = sql & " inner join VTabCCCDJ b on a.CCC_ID=b.CCC_ID " & vbCrLf
             sql = sql & " where pdid is null and b.SH_Staus='已审核'" & vbCrLf
@@ -105,7 +105,7 @@ Partial Public Class HZStore
             ' PD_LastNumber and PD_LastMoney. Every branch must keep the same nine columns in the
             ' same order, or its values shift into another total.
             sql = sql & " SELECT  [WPX_ID], [CCR_Count]='0',[CCC_Count]='0',[CCR_Number]='0',[CCC_Number]='0',[CCR_Money]='0',[CCC_Money]='0', " & vbCrLf
-            sql = sql & " cast([PD_ThisNumber] as numeric) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] " & vbCrLf
+            sql = sql & " cast([PD_ThisNumber] as numeric(18,4)) as PD_ThisNumber ,cast([PD_ThisMoney] as money)as PD_ThisMoney  FROM [VTabPDIIMXWPX] " & vbCrLf
             ' Only the count with the latest pd_Datetime supplies opening figures. With no row in
             ' TabPD the subquery yields null, this branch adds no rows, and the opening values
             ' stay 0.

@@ -223,16 +223,16 @@ Public Class WarehouseTests
 
     <Fact>
     Public Sub SecondCountCarriesTheFirstForwardAndCountsOnlyNewSlips()
-        Slip(Y, "CKRK20261213000007", "已审核", "2026-12-13", {"YL00000012", 1, 0.5})
+        Slip(Y, "CKRK20261213000007", "已审核", "2026-12-13", {"YL00000012", "1.5", 0.5})
         Assert.Equal({"盘点成功"}, Count("PD1", "2026-12-14"))
         Slip(Y, "CKRK20261215000005", "已审核", "2026-12-15", {"YL00000007", 20, 3})
         Slip(Y, "CKCK20261215000006", "已审核", "2026-12-15", {"YL00000012", 2, 4})
         Dim t = W.LoadPd("", "PD2", New DataTable, New UltraGrid)
         Dim cols = {"pd_LastNumber", "Pd_LastMoney", "CCR_Number", "CCR_Money", "CCC_Number", "CCC_Money", "PD_ThisNumber", "PD_ThisMoney"}
         Assert.Equal({6D, 15D, 20D, 60D, 0D, 0D, 26D, 75D}, cols.Select(Function(c) CDec(Row(t, "WPX_ID", "YL00000007")(c))))
-        Assert.Equal({6D, 20.5D, 0D, 0D, 2D, 8D, 4D, 12.5D}, cols.Select(Function(c) CDec(Row(t, "WPX_ID", "YL00000012")(c))))
+        Assert.Equal({6.5D, 20.75D, 0D, 0D, 2D, 8D, 4.5D, 12.75D}, cols.Select(Function(c) CDec(Row(t, "WPX_ID", "YL00000012")(c))))
         Assert.Equal({"盘点成功"}, MsgBoxes.Capture(Sub() W.CreatePd("", t, "PD2", "E1", "李四", "2026-12-15")))
-        Assert.Equal({"PD1|YL00000007|6|15", "PD1|YL00000012|6|20.5", "PD2|YL00000007|26|75", "PD2|YL00000012|4|12.5"}, Db.Table("select PD_ID, WPX_ID, PD_ThisNumber, PD_ThisMoney from VTabPDIIMXWPX order by PD_ID, WPX_ID").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1) & "|" & CDec(r(2)) & "|" & CDbl(r(3))))
+        Assert.Equal({"PD1|YL00000007|6|15", "PD1|YL00000012|6.5|20.75", "PD2|YL00000007|26|75", "PD2|YL00000012|4.5|12.75"}, Db.Table("select PD_ID, WPX_ID, PD_ThisNumber, PD_ThisMoney from VTabPDIIMXWPX order by PD_ID, WPX_ID").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1) & "|" & CDbl(r(2)) & "|" & CDbl(r(3))))
         Assert.Equal("PD2", Db.Table("select PDID from VTabCCRDJ where CCR_ID = 'CKRK20261215000005'").Rows(0)(0))
         Assert.Equal("PD1", Db.Table("select PDID from VTabCCRDJ where CCR_ID = 'CKRK20261210000001'").Rows(0)(0))
         Assert.Equal({"请确定是否有可盘点的原材料/或已盘点过"}, Count("PD3", "2026-12-16"))
