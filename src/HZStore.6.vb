@@ -234,8 +234,8 @@ Partial Public Class HZStore
             End If
         End Sub
         ''' <summary>
-        ''' Records one count from all approved slips that have no PDID yet, carries forward the
-        ''' latest count's closing balances, then stamps those slips with pdID.
+        ''' Stamps all approved slips that have no PDID yet with pdID, records one count from the
+        ''' slips that carry pdID, and carries forward the latest count's closing balances.
         ''' </summary>
         Public Sub CreatePd(ByVal sql As String, ByVal Tab As DataTable, ByVal pdID As String, ByVal userLog As String, ByVal Juser As String, ByVal PDDate As String)
 
@@ -286,9 +286,9 @@ Partial Public Class HZStore
                 ' above.
                 sql = sql & " sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney  from VTabCCRMXWPX a " & vbCrLf
                 sql = sql & " inner join VTabCCRDJ b on a.CCR_ID=b.CCR_ID " & vbCrLf
-                ' Only approved slips without a PDID are counted. The UPDATE at the end stamps
-                ' exactly this set, so nothing is counted twice.
-                sql = sql & " where pdid is null and b.SH_Staus='已审核'" & vbCrLf
+                ' Only the slips that the UPDATEs at the start stamped with pdID are counted, so
+                ' nothing is counted twice and nothing is stamped uncounted.
+                sql = sql & " where pdid='" & Replace(pdID, "'", "''") & "' and b.SH_Staus='已审核'" & vbCrLf
                 sql = sql & "  group by CCR_Number,WPX_ID,CCR_Price,SH_Price  ) a group by wpx_id " & vbCrLf
 
                 ' Each branch fills zeros into the other branches' columns, so the outer sum per
@@ -301,7 +301,7 @@ Partial Public Class HZStore
                 sql = sql & " sum(cast(SH_Number as numeric(18,4))) as CCC_Number,cast(SH_Price as money) as CCC_Price ,sum(cast(SH_Number as numeric(18,4))) * cast(SH_Price as money) as ALLMoney " & vbCrLf
                 sql = sql & "  from VTabCCCMXWPX a " & vbCrLf
                 sql = sql & " inner join VTabCCCDJ b on a.CCC_ID=b.CCC_ID " & vbCrLf
-                sql = sql & "  where pdid is null and b.SH_Staus='已审核'" & vbCrLf
+                sql = sql & "  where pdid='" & Replace(pdID, "'", "''") & "' and b.SH_Staus='已审核'" & vbCrLf
                 sql = sql & "  group by WPX_ID,CCC_Number,CCC_Price,SH_Price " & vbCrLf
                 sql = sql & " ) b group by wpx_id " & vbCrLf
                 sql = sql & "  union all  " & vbCrLf
@@ -331,12 +331,12 @@ Partial Public Class HZStore
                 str = str & sql2 & vbCrLf
 
                 Dim updateCCR_Count As String = " " & vbCrLf
-                ' Stamping comes last, after the totals are read, so the same slips are not read
-                ' again by a later count.
+                ' Stamping comes first and the totals read the stamped slips, so a slip approved
+                ' while the batch runs is left whole for the next count.
                 updateCCR_Count = updateCCR_Count & " UPDATE [VTabCCRDJ] SET [PDID]='" & Replace(pdID, "'", "''") & "' WHERE  pdid is null and SH_Staus='已审核' ;" & vbCrLf
                 updateCCR_Count = updateCCR_Count & " UPDATE [VTabCCCDJ] SET [PDID]= '" & Replace(pdID, "'", "''") & "' WHERE  pdid is null and SH_Staus='已审核' ;" & vbCrLf
 
-                str = str & updateCCR_Count
+                str = updateCCR_Count & str
                 ' The rows are cleared only when the batch reports affected rows.
                 If GGL.ExcQSQL(str) > 0 Then
                     MsgBox("盘点成功", MsgBoxStyle.Information, GGL.Company)
