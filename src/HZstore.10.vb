@@ -315,11 +315,12 @@ Partial Public Class HZStore
                         lv = New ListViewItem(readerA(0).ToString.Trim)
                         With lv
                             lv.SubItems.Add(readerA(1).ToString.Trim)
+                            lv.SubItems.Add(readerA(4).ToString.Trim)
                             If readerA(2) Is DBNull.Value Then
                                 lv.SubItems.Add("0")
+                            Else
+                                lv.SubItems.Add(readerA(2).ToString.Trim)
                             End If
-                            lv.SubItems.Add(readerA(4).ToString.Trim)
-                            lv.SubItems.Add(readerA(2).ToString.Trim)
                             lv.SubItems.Add(readerA(3).ToString.Trim)
                         End With
 
