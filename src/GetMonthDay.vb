@@ -18,7 +18,11 @@ Public Class GetMonthDay
     End Sub
 
     Private Sub loadTime()
-        ' Each rebuild starts from an empty box, so tiles from the previous month do not remain.
+        ' Each rebuild starts from an empty box, so tiles from the previous month do not remain;
+        ' they are disposed, which takes them out of the box and frees their handles.
+        For Each Tile As Control In UltraGroupBox2.Controls.Cast(Of Control).ToArray()
+            Tile.Dispose()
+        Next
         UltraGroupBox2.Controls.Clear()
 
         Dim lefts As Int32 = 0
