@@ -187,6 +187,17 @@ Partial Public Class HZStore
         End Function
 
 
+        ''' <summary>
+        ''' The DELETE of a quote row deleted in the grid, by the order and department the row had; its
+        ''' two values are added to Parms.
+        ''' </summary>
+        Private Function DeleteQuote(ByVal Table As String, ByVal row As DataRow, ByVal Parms As List(Of SqlParameter)) As String
+            Dim k As Integer = Parms.Count
+            Parms.Add(New SqlParameter("@EngNum" & k, row("EngNum", DataRowVersion.Original).ToString))
+            Parms.Add(New SqlParameter("@Dpt" & k, row("DP_Name", DataRowVersion.Original).ToString))
+            Return "DELETE FROM [" & Table & "] WHERE [EngNum]=@EngNum" & k & " and [Dpt]=@Dpt" & k & ";" & vbCrLf
+        End Function
+
         Sub SaveQuote(ByVal DTab As DataTable, ByVal AddEngNum As String, _
                                ByVal UserLog As String)
             Try
@@ -202,10 +213,7 @@ Partial Public Class HZStore
                 For Each row As DataRow In DTab.GetChanges.Rows
                     ' A deleted row takes the order's quote for that department away.
                     If row.RowState = DataRowState.Deleted Then
-                        Dim k As Integer = Parms.Count
-                        Sql += "DELETE FROM [TabDptQuote] WHERE [EngNum]=@EngNum" & k & " and [Dpt]=@Dpt" & k & ";" & vbCrLf
-                        Parms.Add(New SqlParameter("@EngNum" & k, row("EngNum", DataRowVersion.Original).ToString))
-                        Parms.Add(New SqlParameter("@Dpt" & k, row("DP_Name", DataRowVersion.Original).ToString))
+                        Sql += DeleteQuote("TabDptQuote", row, Parms)
                         Continue For
                     End If
                     Dim CodTab As String = "SELECT [EngNum],[WPX_Name],[Dpt] FROM [TabDptQuote]" & vbCrLf & _
@@ -326,10 +334,7 @@ Partial Public Class HZStore
                 For Each row As DataRow In DTab.GetChanges.Rows
                     ' A deleted row takes the order's quote for that department away.
                     If row.RowState = DataRowState.Deleted Then
-                        Dim k As Integer = Parms.Count
-                        Sql += "DELETE FROM [TabDptQuoteWorkers] WHERE [EngNum]=@EngNum" & k & " and [Dpt]=@Dpt" & k & ";" & vbCrLf
-                        Parms.Add(New SqlParameter("@EngNum" & k, row("EngNum", DataRowVersion.Original).ToString))
-                        Parms.Add(New SqlParameter("@Dpt" & k, row("DP_Name", DataRowVersion.Original).ToString))
+                        Sql += DeleteQuote("TabDptQuoteWorkers", row, Parms)
                         Continue For
                     End If
                     Sql += "if exists(SELECT [EngNum],[WPX_Name],[Dpt] FROM " & vbCrLf

@@ -20,10 +20,7 @@ Partial Public Class HZStore
                 For Each Row In Tab.GetChanges.Rows
                     ' A deleted row takes the order's quote for that department away; the price list keeps its price.
                     If Row.RowState = DataRowState.Deleted Then
-                        Dim k As Integer = Parms.Count
-                        SQL += "DELETE FROM [TabDptQuote] WHERE [EngNum]=@EngNum" & k & " and [Dpt]=@Dpt" & k & ";" & vbCrLf
-                        Parms.Add(New SqlParameter("@EngNum" & k, Row("EngNum", DataRowVersion.Original).ToString))
-                        Parms.Add(New SqlParameter("@Dpt" & k, Row("DP_Name", DataRowVersion.Original).ToString))
+                        SQL += DeleteQuote("TabDptQuote", Row, Parms)
                         Continue For
                     End If
                     Dim sqlStr As String = "SELECT [EngNum],[WPX_Name],[Dpt] FROM [TabDptQuote]" & vbCrLf
