@@ -21,10 +21,10 @@ Partial Public Class HZHRM
             Public Sub NewchangesOvertimeType(ByVal DTab As DataTable)
                 If DTab Is Nothing Then Return
                 Dim savest As Boolean = False
-                If savest Then MsgBox("编码不能为空", 64, GGL.Company) : Return
+                If savest Then MsgBox("编码不能为空", MsgBoxStyle.Information, GGL.Company) : Return
                 Dim Sql As String = ""
                 For Each row As DataRow In DTab.Rows
-                    If row("Coding").ToString.Trim = "" Then MsgBox("编码不能为空", 64, GGL.Company) : Return
+                    If row("Coding").ToString.Trim = "" Then MsgBox("编码不能为空", MsgBoxStyle.Information, GGL.Company) : Return
                     Sql += "if exists (SELECT * FROM [TabHRMOvertimeType] where Id='" & row("id").ToString.Replace("'", "''") & "')" + vbCrLf
                     Sql += "begin" + vbCrLf
                     Sql += "UPDATE [TabHRMOvertimeType]" + vbCrLf
@@ -41,9 +41,9 @@ Partial Public Class HZHRM
                 Next
                 If Sql = "" Then Exit Sub
                 If ExcQSQL(Sql) > 0 Then
-                    MsgBox("保存成功", 64, GGL.Company)
+                    MsgBox("保存成功", MsgBoxStyle.Information, GGL.Company)
                 Else
-                    MsgBox("保存失败", 64, GGL.Company)
+                    MsgBox("保存失败", MsgBoxStyle.Information, GGL.Company)
                 End If
             End Sub
         End Class
@@ -66,10 +66,10 @@ Partial Public Class HZHRM
             Public Sub NewchangesFileType(ByVal DTab As DataTable)
                 If DTab Is Nothing Then Return
                 Dim savest As Boolean = False
-                If savest Then MsgBox("编码不能为空", 64, GGL.Company) : Return
+                If savest Then MsgBox("编码不能为空", MsgBoxStyle.Information, GGL.Company) : Return
                 Dim Sql As String = ""
                 For Each row As DataRow In DTab.Rows
-                    If row("Coding").ToString.Trim = "" Then MsgBox("编码不能为空", 64, GGL.Company) : Return
+                    If row("Coding").ToString.Trim = "" Then MsgBox("编码不能为空", MsgBoxStyle.Information, GGL.Company) : Return
                     Sql += "if exists (SELECT * FROM [TabHRMFileType] where Id='" & row("id").ToString.Replace("'", "''") & "')" + vbCrLf
                     Sql += "begin" + vbCrLf
                     Sql += "UPDATE [TabHRMFileType]" + vbCrLf
@@ -86,9 +86,9 @@ Partial Public Class HZHRM
                 Next
                 If Sql = "" Then Exit Sub
                 If ExcQSQL(Sql) > 0 Then
-                    MsgBox("保存成功", 64, GGL.Company)
+                    MsgBox("保存成功", MsgBoxStyle.Information, GGL.Company)
                 Else
-                    MsgBox("保存失败", 64, GGL.Company)
+                    MsgBox("保存失败", MsgBoxStyle.Information, GGL.Company)
                 End If
             End Sub
         End Class

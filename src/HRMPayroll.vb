@@ -37,7 +37,7 @@ Partial Public Class HZHRM
                 Dim Taba As DataTable = dataset(Sql1).Tables(0)
                 Return Taba
             Catch ex As Exception
-                MsgBox(ex.ToString, 64, GGL.Company)
+                MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing
             End Try
 
@@ -80,9 +80,9 @@ Partial Public Class HZHRM
             Next
             If Sql.Trim <> "" Then
                 If ExcQSQL(Sql) Then
-                    MsgBox("保存成功", 64, GGL.Company)
+                    MsgBox("保存成功", MsgBoxStyle.Information, GGL.Company)
                 Else
-                    MsgBox("保存失败", 64, GGL.Company)
+                    MsgBox("保存失败", MsgBoxStyle.Information, GGL.Company)
                 End If
             End If
         End Sub
@@ -108,7 +108,7 @@ Partial Public Class HZHRM
                 Dim Tabadd As DataTable = dataset(Sqla).Tables(0)
                 Return Tabadd
             Catch ex As Exception
-                MsgBox(ex.ToString, 64, GGL.Company)
+                MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing
             End Try
 

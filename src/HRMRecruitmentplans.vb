@@ -11,7 +11,7 @@ Partial Public Class HZHRM
                 Dim Tab As DataTable = dataset(Sql).Tables(0)
                 Return Tab
             Catch ex As Exception
-                MsgBox(ex.ToString, 64, GGL.Company)
+                MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing
             End Try
 
@@ -45,7 +45,7 @@ Partial Public Class HZHRM
                 Dim Tab As DataTable = dataset(Sql).Tables(0)
                 Return Tab
             Catch ex As Exception
-                MsgBox(ex.ToString, 64, GGL.Company)
+                MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing
             End Try
         End Function

@@ -144,19 +144,19 @@ Partial Public Class HZHRM
                         Next
                         If Sql.Length > 0 Then
                             If ExcQSQL(Sql) > 0 Then
-                                MsgBox("设定成功", 64, GGL.Company)
+                                MsgBox("设定成功", MsgBoxStyle.Information, GGL.Company)
                                 u.DisplayLayout.Bands(0).Columns(2).CellClickAction = Infragistics.Win.UltraWinGrid.CellClickAction.EditAndSelectText
                                 u.DisplayLayout.Bands(0).Columns(3).CellClickAction = Infragistics.Win.UltraWinGrid.CellClickAction.EditAndSelectText
                                 Tab.AcceptChanges()
                             Else
-                                MsgBox("设定失败", 64, GGL.Company)
+                                MsgBox("设定失败", MsgBoxStyle.Information, GGL.Company)
                             End If
                         End If
                     End If
                 End If
                 ListBox.Enabled = True
             Else
-                MsgBox("请选择要设定的权限组", 64, GGL.Company)
+                MsgBox("请选择要设定的权限组", MsgBoxStyle.Information, GGL.Company)
             End If
         End Sub
 

@@ -70,16 +70,16 @@ Partial Public Class HZStore
                 ' All statements for all changed rows go to the server as one batch.
                 If GGL.ExcQSQL(SQL, Parms.ToArray) <> Nothing Then
 
-                    MsgBox("保存成功", 64, GGL.Company)
+                    MsgBox("保存成功", MsgBoxStyle.Information, GGL.Company)
                     ' Changes are accepted only on success. After a failure or exception the edits
                     ' stay pending and are sent again on the next save.
                     Tab.AcceptChanges()
                 Else
 
-                    MsgBox("保存失败", 64, GGL.Company)
+                    MsgBox("保存失败", MsgBoxStyle.Information, GGL.Company)
                 End If
             Catch err As Exception
-                MsgBox(err.ToString, 64, GGL.Company)
+                MsgBox(err.ToString, MsgBoxStyle.Information, GGL.Company)
             End Try
         End Sub
 
@@ -253,13 +253,13 @@ Partial Public Class HZStore
                         If SQL.Length > 0 Then
                             ' A result greater than zero counts as success.
                             If GGL.ExcQSQL(SQL) > 0 Then
-                                MsgBox("设定成功", 64, GGL.Company)
+                                MsgBox("设定成功", MsgBoxStyle.Information, GGL.Company)
                                 u.DisplayLayout.Bands(0).Columns("Visible").CellClickAction = Infragistics.Win.UltraWinGrid.CellClickAction.CellSelect
                                 ' Accepting the changes makes the GetChanges check above fail
                                 ' until the grid is edited again.
                                 Tab.AcceptChanges()
                             Else
-                                MsgBox("设定失败", 64, GGL.Company)
+                                MsgBox("设定失败", MsgBoxStyle.Information, GGL.Company)
                             End If
                         End If
                     End If
@@ -267,10 +267,10 @@ Partial Public Class HZStore
                     ' anything was saved.
                     listbox.Enabled = True
                 Else
-                    MsgBox("请选择要设定的权限组", 64, GGL.Company)
+                    MsgBox("请选择要设定的权限组", MsgBoxStyle.Information, GGL.Company)
                 End If
             Catch ex As Exception
-                MsgBox(ex.ToString, 64, GGL.Company)
+                MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
             End Try
         End Sub
 
@@ -393,15 +393,15 @@ Partial Public Class HZStore
                         ' Unlike SaveQ, nothing is accepted or re-enabled here after a successful
                         ' save.
                         If GGL.ExcQSQL(SQL) > 0 Then
-                            MsgBox("设定成功", 64, GGL.Company)
+                            MsgBox("设定成功", MsgBoxStyle.Information, GGL.Company)
 
                         Else
-                            MsgBox("设定失败", 64, GGL.Company)
+                            MsgBox("设定失败", MsgBoxStyle.Information, GGL.Company)
                         End If
                     End If
                 End If
             Catch ex As Exception
-                MsgBox(ex.ToString, 64, GGL.Company)
+                MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
             End Try
         End Sub
 
