@@ -8,7 +8,7 @@ Public Class GetMonthDay
     ''' Any exception from loadTime is shown in a message box, and the screen keeps whatever tiles
     ''' were built before the failure.
     ''' </summary>
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub GetMonthDay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             loadTime()
         Catch ex As Exception
@@ -59,25 +59,22 @@ Public Class GetMonthDay
             DateMonth1.Label1.Text = i
             DateMonth1.Visible = True
 
-            Dim istrue As Int32 = 0
-            Dim sopdate As New ChineseLunisolarCalendar
+            Dim isSunday As Int32 = 0
+            Dim lunar As New ChineseLunisolarCalendar
             Dim nowdate As Date = CDate(GetDate.Value.ToString("yyyy-MM") & "-" & i)
-            Dim nextyear As Int32 = CDbl(GetDate.Value.ToString("yyyy")) + 1
             Dim daymonths As Int32 = 0
 
-            daymonths = sopdate.GetDaysInMonth(GetDate.Value.Year, GetDate.Value.Month)
+            daymonths = lunar.GetDaysInMonth(GetDate.Value.Year, GetDate.Value.Month)
 
-            day = sopdate.GetYear(nowdate) & "年" & sopdate.GetMonth(nowdate) & "月" & sopdate.GetDayOfMonth(nowdate) & "日"
-            If sopdate.GetLeapMonth(sopdate.GetYear(nowdate)) > 0 AndAlso sopdate.GetMonth(nowdate) >= sopdate.GetLeapMonth(sopdate.GetYear(nowdate)) Then
-                day = sopdate.GetYear(nowdate) & "年" & (sopdate.GetMonth(nowdate) - 1) & "月" & sopdate.GetDayOfMonth(nowdate) & "日"
+            day = lunar.GetYear(nowdate) & "年" & lunar.GetMonth(nowdate) & "月" & lunar.GetDayOfMonth(nowdate) & "日"
+            If lunar.GetLeapMonth(lunar.GetYear(nowdate)) > 0 AndAlso lunar.GetMonth(nowdate) >= lunar.GetLeapMonth(lunar.GetYear(nowdate)) Then
+                day = lunar.GetYear(nowdate) & "年" & (lunar.GetMonth(nowdate) - 1) & "月" & lunar.GetDayOfMonth(nowdate) & "日"
 
             End If
 
 
 
             Dim convdate As Date
-
-            convdate = New Date
 
             convdate = Convert.ToDateTime(GetDate.Value.Year & "-" & GetDate.Value.Month & "-" & i)
 
@@ -107,11 +104,11 @@ Public Class GetMonthDay
                     ' Sunday closes the row: tops moves down here, but this tile is drawn one
                     ' height back up, so the next Monday opens the new row.
                     tops = tops + DateMonth1.Height
-                    istrue = 1
+                    isSunday = 1
 
             End Select
 
-            If istrue = 1 Then
+            If isSunday = 1 Then
                 DateMonth1.Location = New Point(rights, tops - DateMonth1.Height)
             Else
                 DateMonth1.Location = New Point(rights, tops)
@@ -137,7 +134,7 @@ Public Class GetMonthDay
     ''' <summary>
     ''' This fires on every change of the picker, so each up-down step rebuilds the whole grid.
     ''' </summary>
-    Private Sub DateTimePicker1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles GetDate.ValueChanged
+    Private Sub GetDate_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles GetDate.ValueChanged
         Try
             loadTime()
         Catch ex As Exception
@@ -148,11 +145,11 @@ Public Class GetMonthDay
 
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim sopdate As New ChineseLunisolarCalendar
+        Dim lunar As New ChineseLunisolarCalendar
         Dim nowdate As Date = CDate("2010-01-14")
-        Dim Days As Int32 = sopdate.GetDayOfMonth(nowdate)
-        Dim Years As Int32 = sopdate.GetDaysInYear(nowdate.Year)
-        Dim Months As Int32 = sopdate.GetDaysInMonth(nowdate.Year, nowdate.Month)
-        MsgBox("阳历" & sopdate.GetYear(nowdate) & "年" & sopdate.GetMonth(nowdate) & "月" & sopdate.GetDayOfMonth(nowdate) & "日")
+        Dim Days As Int32 = lunar.GetDayOfMonth(nowdate)
+        Dim Years As Int32 = lunar.GetDaysInYear(nowdate.Year)
+        Dim Months As Int32 = lunar.GetDaysInMonth(nowdate.Year, nowdate.Month)
+        MsgBox("阳历" & lunar.GetYear(nowdate) & "年" & lunar.GetMonth(nowdate) & "月" & lunar.GetDayOfMonth(nowdate) & "日")
     End Sub
 End Class

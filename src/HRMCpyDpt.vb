@@ -27,11 +27,11 @@ Partial Public Class HZHRM
 
                 If row("CPY_dptToptype") Is DBNull.Value Then
                 ElseIf Topnode.Name = row("CPY_dptToptype") Then
-                    Dim Tabstrip As New TreeNode
-                    Tabstrip.Text = row("CPY_dptText")
-                    Tabstrip.Name = row("CPY_dptName")
-                    Topnode.Nodes.Add(Tabstrip)
-                    Me.nodea(Tabstrip, Tab)
+                    Dim child As New TreeNode
+                    child.Text = row("CPY_dptText")
+                    child.Name = row("CPY_dptName")
+                    Topnode.Nodes.Add(child)
+                    Me.nodea(child, Tab)
                 End If
             Next
             Return Topnode

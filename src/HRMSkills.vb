@@ -29,11 +29,11 @@ Partial Public Class HZHRM
 
                 If row("SkillsTopType") Is DBNull.Value Then
                 ElseIf Topnode.Name = row("SkillsTopType") Then
-                    Dim Tabstrip As New TreeNode
-                    Tabstrip.Text = row("SkillsText")
-                    Tabstrip.Name = row("SkillsName")
-                    Topnode.Nodes.Add(Tabstrip)
-                    Me.nodea(Tabstrip, Tab)
+                    Dim child As New TreeNode
+                    child.Text = row("SkillsText")
+                    child.Name = row("SkillsName")
+                    Topnode.Nodes.Add(child)
+                    Me.nodea(child, Tab)
                 End If
             Next
             Return Topnode
@@ -67,17 +67,17 @@ Partial Public Class HZHRM
 
                 If row("SkillsTopType") Is DBNull.Value Then
                 ElseIf Topnode.Name = row("SkillsTopType") Then
-                    Dim Tabstrip As New TreeNode
-                    Tabstrip.Text = row("SkillsText")
-                    Tabstrip.Name = row("SkillsName")
+                    Dim child As New TreeNode
+                    child.Text = row("SkillsText")
+                    child.Name = row("SkillsName")
                     If row("SkillsName").ToString = "" Then
-                        Tabstrip.ImageIndex = 0
+                        child.ImageIndex = 0
                     Else
-                        Tabstrip.ImageIndex = 1
+                        child.ImageIndex = 1
                     End If
 
-                    Topnode.Nodes.Add(Tabstrip)
-                    Me.nodeaA(Tabstrip, Tab)
+                    Topnode.Nodes.Add(child)
+                    Me.nodeaA(child, Tab)
                 End If
             Next
             Return Topnode

@@ -134,25 +134,25 @@ Partial Public Class HZStore
                 strSQL = strSQL & ""
                 strSQL = strSQL & "create view [" & VTab & "] "
                 strSQL = strSQL & "  as " & vbCrLf
-                Dim strsql2 As String = ""
+                Dim union As String = ""
                 For Each ROW In GGL.dataset(tabSql).Tables(0).Rows
-                    strsql2 += "select * from " & ROW(0) & vbCrLf
-                    strsql2 += " union all " & vbCrLf
+                    union += "select * from " & ROW(0) & vbCrLf
+                    union += " union all " & vbCrLf
                 Next
-                strsql2 = strsql2.Remove(strsql2.Length - 11, 11)
-                strSQL += strsql2
+                union = union.Remove(union.Length - 11, 11)
+                strSQL += union
             Else
                 strSQL = "ALTER  view [" & VTab & "]   as  "
-                Dim astr As String = ""
+                Dim union As String = ""
                 Dim sql1 As String
 
                 sql1 = "select name from sysobjects where name like '" & TabPrefix & "%'" & vbCrLf
                 For Each ROW In GGL.dataset(sql1).Tables(0).Rows
-                    astr += "select * from " & ROW(0) & vbCrLf
-                    astr += " union all " & vbCrLf
+                    union += "select * from " & ROW(0) & vbCrLf
+                    union += " union all " & vbCrLf
                 Next
-                astr = astr.Remove(astr.Length - 11, 11)
-                strSQL += astr
+                union = union.Remove(union.Length - 11, 11)
+                strSQL += union
             End If
             If GGL.ExcQSQL(strSQL) = -1 Then
             Else
@@ -204,25 +204,25 @@ Partial Public Class HZStore
                 strSQL = strSQL & ""
                 strSQL = strSQL & " create view [" & VTab & "] "
                 strSQL = strSQL & "  as " & vbCrLf
-                Dim strsql2 As String = ""
+                Dim union As String = ""
                 For Each ROW In GGL.dataset(tabSql).Tables(0).Rows
-                    strsql2 += "select * from " & ROW(0) & vbCrLf
-                    strsql2 += " union all " & vbCrLf
+                    union += "select * from " & ROW(0) & vbCrLf
+                    union += " union all " & vbCrLf
                 Next
-                strsql2 = strsql2.Remove(strsql2.Length - 11, 11)
-                strSQL += strsql2
+                union = union.Remove(union.Length - 11, 11)
+                strSQL += union
 
             Else
                 strSQL = " ALTER  view [" & VTab & "]  as  " & vbCrLf
-                Dim astr As String = ""
+                Dim union As String = ""
                 Dim sql1 As String
                 sql1 = "select name from sysobjects where name like '" & TabPrefix & "%'" & vbCrLf
                 For Each ROW In GGL.dataset(sql1).Tables(0).Rows
-                    astr += "select * from " & ROW(0) & vbCrLf
-                    astr += " union all " & vbCrLf
+                    union += "select * from " & ROW(0) & vbCrLf
+                    union += " union all " & vbCrLf
                 Next
-                astr = astr.Remove(astr.Length - 11, 11)
-                strSQL += astr
+                union = union.Remove(union.Length - 11, 11)
+                strSQL += union
             End If
             If GGL.ExcQSQL(strSQL) = -1 Then
             Else

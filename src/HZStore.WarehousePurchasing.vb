@@ -1,15 +1,15 @@
 Partial Public Class HZStore
     Partial Class Warehouse
         Public Sub CreateCCRMXWPX(ByVal fDateKey As String)
-            Dim CCRMXWPXtab, CCAMXWPXtabName, CCRMXWPXSJ As String
+            Dim CCRMXWPXtab, CCRMXWPXtabName, CCRMXWPXSJ As String
             CCRMXWPXtab = "TabCCRMXWPX"
-            CCAMXWPXtabName = "TabCCRMXWPX"
+            CCRMXWPXtabName = "TabCCRMXWPX"
             Dim VCCRMXWPXtabName As String = "VTabCCRMXWPX"
-            CCAMXWPXtabName = CCAMXWPXtabName + fDateKey
+            CCRMXWPXtabName = CCRMXWPXtabName + fDateKey
             CCRMXWPXSJ = ""
-            CCRMXWPXSJ = CCRMXWPXSJ + "if not exists ( select name from sysobjects where name=N'" & CCAMXWPXtabName & "' and type ='u' ) " & vbCrLf
+            CCRMXWPXSJ = CCRMXWPXSJ + "if not exists ( select name from sysobjects where name=N'" & CCRMXWPXtabName & "' and type ='u' ) " & vbCrLf
             CCRMXWPXSJ = CCRMXWPXSJ + "  begin  " & vbCrLf
-            CCRMXWPXSJ = CCRMXWPXSJ + "  CREATE TABLE[" & CCAMXWPXtabName & "] (  " & vbCrLf
+            CCRMXWPXSJ = CCRMXWPXSJ + "  CREATE TABLE[" & CCRMXWPXtabName & "] (  " & vbCrLf
             CCRMXWPXSJ = CCRMXWPXSJ + " [fDateKey] [varchar](100)  COLLATE Chinese_PRC_CI_AS NOT NULL,  " & vbCrLf
             CCRMXWPXSJ = CCRMXWPXSJ + " [CCRWPX_ID]  [varchar](200) COLLATE Chinese_PRC_CI_AS NOT NULL," & vbCrLf
             CCRMXWPXSJ = CCRMXWPXSJ + " [CCR_ID] [varchar] (100) COLLATE Chinese_PRC_CI_AS NULL ," & vbCrLf

@@ -61,41 +61,41 @@ Partial Public Class HZStore
             sql1 = "select name from sysobjects where name=N'" + VTabName + "' and type ='V'"
 
 
-            Dim x1 As String = ""
+            Dim sqlstr As String = ""
             If ExcScalar(sql1) = "" Then
                 '新建视图：
                 Dim sql2 As String
 
                 sql2 = "select name from sysobjects where name like '" + "TabCCCDJ" + "%'" + vbCrLf
 
-                x1 += ""
-                x1 += "create view [" + VTabName + "] " + vbCrLf
-                x1 += "  as " + vbCrLf
-                Dim s61 As String = ""
+                sqlstr += ""
+                sqlstr += "create view [" + VTabName + "] " + vbCrLf
+                sqlstr += "  as " + vbCrLf
+                Dim union As String = ""
 
                 For Each ccRow In dataset(sql2).Tables(0).Rows
 
-                    s61 += "select * from " & ccRow(0) & vbCrLf
-                    s61 += " union all " + vbCrLf
+                    union += "select * from " & ccRow(0) & vbCrLf
+                    union += " union all " + vbCrLf
                 Next
-                s61 = s61.Remove(s61.Length - 11, 11)
-                x1 += s61
+                union = union.Remove(union.Length - 11, 11)
+                sqlstr += union
             Else
-                x1 = "ALTER  view [" + VTabName + "]   as  " + vbCrLf
-                Dim s6 As String = ""
+                sqlstr = "ALTER  view [" + VTabName + "]   as  " + vbCrLf
+                Dim union As String = ""
                 Dim sql2 As String
                 sql2 = "select name from sysobjects where name like '" + "TabCCCDJ" + "%'" + vbCrLf
 
                 For Each ccRow In dataset(sql2).Tables(0).Rows
 
-                    s6 += "select * from " & ccRow(0) & vbCrLf
-                    s6 += " union all " + vbCrLf
+                    union += "select * from " & ccRow(0) & vbCrLf
+                    union += " union all " + vbCrLf
                 Next
-                s6 = s6.Remove(s6.Length - 11, 11)
-                x1 += s6
+                union = union.Remove(union.Length - 11, 11)
+                sqlstr += union
             End If
 
-            If ExcQSQL(x1) <> -1 Then
+            If ExcQSQL(sqlstr) <> -1 Then
             End If
         End Sub
 
@@ -148,7 +148,7 @@ Partial Public Class HZStore
             End If
 
 
-            Dim x1 As String = ""
+            Dim sqlstr As String = ""
 
 
             sql1 = "select name from sysobjects where name=N'" + VTabName + "' and type ='V'"
@@ -159,21 +159,21 @@ Partial Public Class HZStore
                 sql2 = "select name from sysobjects where name like '" + "TabCCCMXWPX" + "%'"
 
 
-                x1 += ""
-                x1 += " create view [" + VTabName + "] " + vbCrLf
-                x1 += "  as " + vbCrLf
-                Dim s61 As String = ""
+                sqlstr += ""
+                sqlstr += " create view [" + VTabName + "] " + vbCrLf
+                sqlstr += "  as " + vbCrLf
+                Dim union As String = ""
 
                 For Each ccRow In dataset(sql2).Tables(0).Rows
 
-                    s61 += "select * from " & ccRow(0) & vbCrLf
-                    s61 += " union all " + vbCrLf
+                    union += "select * from " & ccRow(0) & vbCrLf
+                    union += " union all " + vbCrLf
                 Next
-                s61 = s61.Remove(s61.Length - 11, 11)
-                x1 += s61
+                union = union.Remove(union.Length - 11, 11)
+                sqlstr += union
             Else
-                x1 = " ALTER  view [" + VTabName + "]  as  " + vbCrLf
-                Dim s6 As String = ""
+                sqlstr = " ALTER  view [" + VTabName + "]  as  " + vbCrLf
+                Dim union As String = ""
 
                 Dim sql2 As String
 
@@ -182,14 +182,14 @@ Partial Public Class HZStore
 
                 For Each ccRow In dataset(sql2).Tables(0).Rows
 
-                    s6 += "select * from " & ccRow(0) & vbCrLf
-                    s6 += " union all " + vbCrLf
+                    union += "select * from " & ccRow(0) & vbCrLf
+                    union += " union all " + vbCrLf
                 Next
-                s6 = s6.Remove(s6.Length - 11, 11)
-                x1 += s6
+                union = union.Remove(union.Length - 11, 11)
+                sqlstr += union
             End If
 
-            If ExcQSQL(x1) = -1 Then
+            If ExcQSQL(sqlstr) = -1 Then
             End If
         End Sub
 
@@ -376,7 +376,7 @@ Partial Public Class HZStore
             sql1 = "select name from sysobjects where name=N'" + VTabName + "' and type ='V'"
 
 
-            Dim x1 As String = ""
+            Dim sqlstr As String = ""
 
             If ExcScalar(sql1) = "" Then
                 '新建视图：
@@ -384,37 +384,37 @@ Partial Public Class HZStore
 
                 sql2 = "select name from sysobjects where name like '" + "TabCCRDJ" + "%'"
 
-                x1 += ""
-                x1 += "create view [" + VTabName + "] "
-                x1 += "  as "
-                Dim s61 As String = ""
+                sqlstr += ""
+                sqlstr += "create view [" + VTabName + "] "
+                sqlstr += "  as "
+                Dim union As String = ""
 
                 For Each ccRow In dataset(sql2).Tables(0).Rows
 
-                    s61 += "select * from " & ccRow(0)
-                    s61 += " union all "
+                    union += "select * from " & ccRow(0)
+                    union += " union all "
                 Next
-                s61 = s61.Remove(s61.Length - 11, 11)
-                x1 += s61
+                union = union.Remove(union.Length - 11, 11)
+                sqlstr += union
 
 
             Else
-                x1 = "ALTER  view [" + VTabName + "]   as  "
-                Dim s6 As String = ""
+                sqlstr = "ALTER  view [" + VTabName + "]   as  "
+                Dim union As String = ""
                 Dim sql2 As String
                 sql2 = "select name from sysobjects where name like '" + "TabCCRDJ" + "%'"
 
                 For Each ccRow In dataset(sql2).Tables(0).Rows
 
-                    s6 += "select * from " & ccRow(0)
-                    s6 += " union all "
+                    union += "select * from " & ccRow(0)
+                    union += " union all "
                 Next
-                s6 = s6.Remove(s6.Length - 11, 11)
-                x1 += s6
+                union = union.Remove(union.Length - 11, 11)
+                sqlstr += union
 
             End If
 
-            If ExcQSQL(x1) <> -1 Then
+            If ExcQSQL(sqlstr) <> -1 Then
             End If
         End Sub
 

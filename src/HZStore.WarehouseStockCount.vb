@@ -155,7 +155,7 @@ Partial Public Class HZStore
         Public Sub CreateCCRMXWPXPd(ByVal fDateKey As String)
             Dim sqlUsed As String
             Dim sql As String
-            Dim Job As String = "TabPDIIMXWPX"
+            Dim TabPrefix As String = "TabPDIIMXWPX"
             Dim newTabName As String = "TabPDIIMXWPX"
             Dim newVName As String = "VTabPDIIMXWPX"
             newTabName = newTabName & fDateKey
@@ -196,40 +196,40 @@ Partial Public Class HZStore
 
             End If
             '重建视图
-            Dim sd As String = ""
+            Dim sqlstr As String = ""
             sqlUsed = "select name from sysobjects where name=N'" & newVName & "' and type ='V'"
             ' An empty result means the view does not exist yet, so it is created; otherwise it is
             ' altered to cover the current set of tables.
             If GGL.ExcScalar(sqlUsed) = "" Then
-                Dim sds As String
+                Dim tabSql As String
                 Dim objectQuery As String = ""
                 ' The view name starts with "V", so this prefix match never lists the view itself,
                 ' only the yearly tables.
-                sds = "select name from sysobjects where name like '" & Job & "%'"
-                sd = sd & ""
-                sd = sd & " create view [" & newVName & "] "
-                sd = sd & "  as "
-                For Each obj In GGL.DataSet(sds).Tables(0).Rows
-                    objectQuery = objectQuery + ("select * from " & obj(0))
+                tabSql = "select name from sysobjects where name like '" & TabPrefix & "%'"
+                sqlstr = sqlstr & ""
+                sqlstr = sqlstr & " create view [" & newVName & "] "
+                sqlstr = sqlstr & "  as "
+                For Each row In GGL.DataSet(tabSql).Tables(0).Rows
+                    objectQuery = objectQuery + ("select * from " & row(0))
                     objectQuery = objectQuery & " union all "
                 Next
                 ' Drops the last " union all " (11 characters). This needs at least one matching
                 ' table, or Remove gets a negative index.
                 objectQuery = objectQuery.Remove(objectQuery.Length - 11, 11)
-                sd = sd & objectQuery
+                sqlstr = sqlstr & objectQuery
             Else
-                sd = " ALTER  view [" & newVName & "]  as  "
+                sqlstr = " ALTER  view [" & newVName & "]  as  "
                 Dim objectQuery As String = ""
-                Dim sds As String
-                sds = "select name from sysobjects where name like '" & Job & "%'"
-                For Each obj In GGL.DataSet(sds).Tables(0).Rows
-                    objectQuery = objectQuery + ("select * from " & obj(0))
+                Dim tabSql As String
+                tabSql = "select name from sysobjects where name like '" & TabPrefix & "%'"
+                For Each row In GGL.DataSet(tabSql).Tables(0).Rows
+                    objectQuery = objectQuery + ("select * from " & row(0))
                     objectQuery = objectQuery & " union all "
                 Next
                 objectQuery = objectQuery.Remove(objectQuery.Length - 11, 11)
-                sd = sd & objectQuery
+                sqlstr = sqlstr & objectQuery
             End If
-            If GGL.ExcQSQL(sd) = -1 Then
+            If GGL.ExcQSQL(sqlstr) = -1 Then
 
             End If
         End Sub
@@ -239,36 +239,35 @@ Partial Public Class HZStore
         ''' </summary>
         Public Sub CreatePd(ByVal sql As String, ByVal Tab As DataTable, ByVal pdID As String, ByVal userLog As String, ByVal Juser As String, ByVal PDDate As String)
 
-            Dim Retuns As Integer = 0
+            Dim CountableRows As Integer = 0
             ' A row counts if its goods-in or goods-out count is not "0" after spaces are removed.
             ' If no row counts, the method stops and writes nothing.
             For Each row In Tab.Rows
                 If row("CCRCount").ToString.Trim.Replace(" ", "") <> "0" Then
                     '存在入库单据
-                    Retuns = Retuns + 1
+                    CountableRows = CountableRows + 1
                 Else
                     If row("CCCount").ToString.Trim.Replace(" ", "") <> "0" Then
                         '存在出库单据
-                        Retuns = Retuns + 1
+                        CountableRows = CountableRows + 1
                     End If
                 End If
             Next
-            Dim yaer As String
-            If Retuns = 0 Then
+            Dim fDateKey As String
+            If CountableRows = 0 Then
                 MsgBox("请确定是否有可盘点的原材料/或已盘点过", MsgBoxStyle.Information, GGL.Company)
                 Exit Sub
             Else
                 ' The yearly table and fDateKey come from the current clock year, not from PDDate.
-                Dim strYaer As Date = Now
-                yaer = strYaer.Year
-                CreateCCRMXWPXPd(yaer)
+                fDateKey = Now.Year
+                CreateCCRMXWPXPd(fDateKey)
 
                 sql = ""
                 sql = sql & " select replace(isnull(dd.wpx_name,''),' ','')+' '+replace(isnull(dd.WPX_GG,''),' ','')+' '+ replace(isnull(dd.WPX_YS,''),' ','') +' '+replace(isnull(dd.WPX_TM,''),' ','')   " & vbCrLf
                 ' Closing equals opening plus in minus out, e.g. 100 + 40 − 25 = 75. Money is
                 ' worked out the same way.
                 sql = sql & "  as fullName,cast(pd_LastNumber as numeric(18,4)) + cast(CCR_Number as numeric(18,4)) - cast(CCC_Number as numeric(18,4)) as PD_ThisNumber ,Pd_LastMoney +CCR_Money -CCC_Money as PD_ThisMoney , " & vbCrLf
-                sql = sql & " bb.* ,'" & Replace(pdID, "'", "''") & "'as PDID ,newid() as  PDMX_ID ,'" & yaer & "' as fDateKey " & vbCrLf
+                sql = sql & " bb.* ,'" & Replace(pdID, "'", "''") & "'as PDID ,newid() as  PDMX_ID ,'" & fDateKey & "' as fDateKey " & vbCrLf
                 ' The column order of this temp table must match the insert list further down,
                 ' position by position.
                 sql = sql & " into #VTabPDIIMXWPX "

@@ -15,15 +15,14 @@ Partial Public Class HZStore
         ''' result, which is also returned.
         ''' </summary>
         Function LoadPd(ByVal sql As String, ByVal pdID As String, ByVal Tab As System.Data.DataTable, ByVal u As Infragistics.Win.UltraWinGrid.UltraGrid) As System.Data.DataTable
-            Dim sdt As String
-            Dim now1 As DateTime = Now()
+            Dim fDateKey As String
             ' Current year as text. It is passed to CreateCCRMXWPXPd and written into every row as
             ' fDateKey.
-            sdt = now1.Year
-            CreateCCRMXWPXPd(sdt)
+            fDateKey = Now.Year
+            CreateCCRMXWPXPd(fDateKey)
             sql = sql & "  select replace(isnull(dd.wpx_name,''),' ','')+' '+replace(isnull(dd.WPX_GG,''),' ','')+' '+ replace(isnull(dd.WPX_YS,''),' ','') +' '+replace(isnull(dd.WPX_TM,''),' ','') " & vbCrLf
             sql = sql & "   as fullName,cast(pd_LastNumber as float) + cast(CCR_Number as float) - cast(CCC_Number as float) as PD_ThisNumber ,cast(Pd_LastMoney as money) +cast(CCR_Money as money)-cast(CCC_Money as money) as PD_ThisMoney ," & vbCrLf
-            sql = sql & "  bb.* ,'" & Replace(pdID, "'", "''") & "'as PDID ,newid() as  PDMX_ID ,'" & sdt & "' as fDateKey " & vbCrLf
+            sql = sql & "  bb.* ,'" & Replace(pdID, "'", "''") & "'as PDID ,newid() as  PDMX_ID ,'" & fDateKey & "' as fDateKey " & vbCrLf
             sql = sql & "  from ( " & vbCrLf
 
             sql = sql & "  select DIstinct wpx_id ,sum(CCRCount) as CCRCount, sum(CCCCount) as CCCount, " & vbCrLf
@@ -70,7 +69,7 @@ Partial Public Class HZStore
 
             ' pdID goes into every row with apostrophes doubled. newid() gives each row a new
             ' PDMX_ID on every run.
-            sql = sql & "'" & Replace(pdID, "'", "''") & "'as PDID ,newid() as  PDMX_ID ,'" & sdt & "' as fDateKey " & vbCrLf
+            sql = sql & "'" & Replace(pdID, "'", "''") & "'as PDID ,newid() as  PDMX_ID ,'" & fDateKey & "' as fDateKey " & vbCrLf
 
             sql = sql & "  from ( " & vbCrLf
             sql = sql & "select DIstinct wpx_id ,sum(CCRCount) as CCRCount, sum(CCCCount) as CCCount, " & vbCrLf
@@ -165,8 +164,8 @@ Partial Public Class HZStore
             Dim Tab, Tab2 As DataTable
 
             Tab = GGL.dataset(sql).Tables(0)
-            Dim E As String
-            E = ""
+            Dim QuoteColumns As String
+            QuoteColumns = ""
 
             Dim r As DataRow
             For Each r In Tab.Rows
@@ -175,18 +174,18 @@ Partial Public Class HZStore
                 ' either character.
                 Dim dpLiteral As String = Replace(r("DP_Name").ToString(), "'", "''")
                 Dim dpIdent As String = Replace(r("DP_Name").ToString(), "]", "]]")
-                E += "sum(case Dpt when '" & dpLiteral & "' then B_Price else 0 end) [" & dpIdent & "报价] ," & vbCrLf
-                E += "sum(case Dpt when '" & dpLiteral & "' then B_Money else 0 end) [" & dpIdent & "报价金额] ," & vbCrLf
+                QuoteColumns += "sum(case Dpt when '" & dpLiteral & "' then B_Price else 0 end) [" & dpIdent & "报价] ," & vbCrLf
+                QuoteColumns += "sum(case Dpt when '" & dpLiteral & "' then B_Money else 0 end) [" & dpIdent & "报价金额] ," & vbCrLf
             Next
             ' Each entry ends with " ," and CR LF, so Trim(",") stops at the line break and the
-            ' last comma stays. The query needs that comma, because sum(B_Money) follows E
-            ' directly.
-            E = E.Trim(",")
+            ' last comma stays. The query needs that comma, because sum(B_Money)
+            ' follows QuoteColumns directly.
+            QuoteColumns = QuoteColumns.Trim(",")
             sql = ""
             sql = sql & "select a.[EngNum], a.[WPX_Name],a.[DD_Number],b.*" & vbCrLf
             sql = sql & "from TabEngNum a inner join (" & vbCrLf
             sql = sql & "SELECT " & vbCrLf
-            sql = sql & E & vbCrLf
+            sql = sql & QuoteColumns & vbCrLf
             sql = sql & "sum(B_Money)[总金额]," & vbCrLf
             sql = sql & "[EngNum], [WPX_Name],[DD_Number]" & vbCrLf
             sql = sql & "FROM [TabDptQuote] " & vbCrLf
@@ -203,7 +202,7 @@ Partial Public Class HZStore
             sql = sql & "where Ingredients='1') d on a.EngNum=d.EngNum " & vbCrLf
             sql = sql & "left join (" & vbCrLf
             sql = sql & "SELECT " & vbCrLf
-            sql = sql & E & vbCrLf
+            sql = sql & QuoteColumns & vbCrLf
             sql = sql & "sum(B_Money)[总金额],[EngNum], [WPX_Name]" & vbCrLf
             sql = sql & "FROM [TabDptQuote] " & vbCrLf
             sql = sql & "group by [EngNum], [WPX_Name],[DD_Number] ) c" & vbCrLf
@@ -218,35 +217,35 @@ Partial Public Class HZStore
         ''' </summary>
         Public Sub loadMaterielStatII(ByVal u As UltraGrid, ByVal StartDate As DateTimePicker)
             Dim sql As String
-            ' At least one subject row is needed here. With none, B stays empty and the 总金额 alias
-            ' has no expression in front of it.
+            ' At least one subject row is needed here. With none, QuoteTotal stays empty and the 总金额
+            ' alias has no expression in front of it.
             sql = "SELECT [DP_Name]FROM [TabQuotationSubject]"
 
             Dim Tab As DataTable
 
             Tab = GGL.dataset(sql).Tables(0)
-            Dim E, B As String
+            Dim QuoteColumns, QuoteTotal As String
 
-            E = "" : B = ""
+            QuoteColumns = "" : QuoteTotal = ""
 
             For Each r As DataRow In Tab.Rows
                 ' Same escaping as in loadMaterielStat, once for the literal and once for the
                 ' column name.
                 Dim dpLiteral As String = Replace(r("DP_Name").ToString(), "'", "''")
                 Dim dpIdent As String = Replace(r("DP_Name").ToString(), "]", "]]")
-                E += "sum(case Dpt when '" & dpLiteral & "' then B_Price else 0 end) [" & dpIdent & "报价] ," & vbCrLf
+                QuoteColumns += "sum(case Dpt when '" & dpLiteral & "' then B_Price else 0 end) [" & dpIdent & "报价] ," & vbCrLf
                 ' Each subject's amount is order quantity times that subject's price, rounded to
                 ' two decimals. For example, 500 at 1.25 gives 625.00. Rows whose Dpt matches no
                 ' subject add 0.
-                E += "sum(case Dpt when '" & dpLiteral & "' then cast(cast(a.DD_Number as float) * b.B_Price as decimal(38,2)) else 0 end) [" & dpIdent & "报价金额] ," & vbCrLf
-                B += "c.[" & dpIdent & "报价金额] + " & vbCrLf
+                QuoteColumns += "sum(case Dpt when '" & dpLiteral & "' then cast(cast(a.DD_Number as float) * b.B_Price as decimal(38,2)) else 0 end) [" & dpIdent & "报价金额] ," & vbCrLf
+                QuoteTotal += "c.[" & dpIdent & "报价金额] + " & vbCrLf
             Next
             ' The trailing comma survives this trim, as above, and separates the last pivot column
             ' from a.EngNum.
-            E = E.Trim(",")
+            QuoteColumns = QuoteColumns.Trim(",")
             ' Trim removes the final CR LF and space, then TrimEnd drops the dangling plus.
             ' Subjects A and B give "c.[A报价金额] + c.[B报价金额]", which is the sum shown as 总金额.
-            B = B.Trim().TrimEnd("+")
+            QuoteTotal = QuoteTotal.Trim().TrimEnd("+")
 
             sql = ""
             sql = "select convert(varchar(10),a.StartDate,120)as StartDate,a.EngNum,a.WPX_Name,d.TotalConsumption,a.DD_Number,b.TotalAllNum,b.price," & vbCrLf
@@ -256,13 +255,13 @@ Partial Public Class HZStore
             ' Shown as text ending in % under a one-space column name. A DD_Number of zero makes
             ' the division fail, and the whole query returns an error.
             sql = sql & "cast(cast(((b.TotalAllNum/a.DD_Number) *0.1-0.1) as decimal(38,2)) *100 as varchar) + '%'as ' ',c.*," & vbCrLf
-            sql = sql & B & vbCrLf
+            sql = sql & QuoteTotal & vbCrLf
             sql = sql & " as '总金额'" & vbCrLf
             sql = sql & "from TabEngNum a left join TabEngNumAlgorithm b  " & vbCrLf
             sql = sql & "on a.EngNum=b.EngNum left join (select * from  TabEngNumWPX " & vbCrLf
             sql = sql & "where Ingredients='1') d on a.EngNum=d.EngNum inner join ( " & vbCrLf
             sql = sql & "SELECT " & vbCrLf
-            sql = sql & E & vbCrLf
+            sql = sql & QuoteColumns & vbCrLf
             sql = sql & "a.EngNum" & vbCrLf
             sql = sql & "FROM TabEngNum a left join TabItemsPrice b" & vbCrLf
             sql = sql & "on a.WPX_Name=b.WPX_Name " & vbCrLf

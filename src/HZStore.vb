@@ -105,31 +105,31 @@ Partial Public Class HZStore
                 If item("TopType") Is DBNull.Value Then
                 ElseIf tool.Name = item("Toptype") Then
 
-                    Dim its As New ToolStripMenuItem
-                    its.Text = item("SysGroupText")
-                    its.Name = item("SysGroupName")
+                    Dim child As New ToolStripMenuItem
+                    child.Text = item("SysGroupText")
+                    child.Name = item("SysGroupName")
                     ' Indexes 3 and 4 are enable and visible because of their place in loadMen's
                     ' SELECT. Reordering that column list changes which flag is read here.
                     If item(3) = "0" Then
-                        its.Enabled = False
+                        child.Enabled = False
                     Else
-                        its.Enabled = True
+                        child.Enabled = True
                     End If
 
                     ' The visible column holds a hide flag: 0 shows the item and any other value
                     ' hides it. A function with no TabTwo row for the group reads enable 0 and
                     ' visible 0 through isnull, so it is shown but greyed out.
                     If item(4) = "0" Then
-                        its.Visible = True
+                        child.Visible = True
                     Else
-                        its.Visible = False
+                        child.Visible = False
                     End If
-                    tool.DropDownItems.Add(its)
+                    tool.DropDownItems.Add(child)
                     ' Toptype links a row to its parent's SysGroupName, and the recursion follows
                     ' that link. The links must form a tree: a row naming itself as parent, or any
                     ' cycle, recurses without end. Each level scans every row, so the work grows
                     ' with nodes times rows.
-                    toolMenuItem(its, Tab)
+                    toolMenuItem(child, Tab)
                 End If
             Next
             Return tool
@@ -174,11 +174,11 @@ Partial Public Class HZStore
                 If item("TopType") Is DBNull.Value Then
                 ElseIf Topnode.Name = item("Toptype") Then
 
-                    Dim its As New TreeNode
-                    its.Text = item("SysGroupText")
-                    its.Name = item("SysGroupName")
-                    Topnode.Nodes.Add(its)
-                    toolMenuItem(its, Tab)
+                    Dim child As New TreeNode
+                    child.Text = item("SysGroupText")
+                    child.Name = item("SysGroupName")
+                    Topnode.Nodes.Add(child)
+                    toolMenuItem(child, Tab)
                 End If
             Next
             Return Topnode

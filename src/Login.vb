@@ -39,21 +39,21 @@ Partial Public Class HZHRM
 
                 If row("TopType") Is DBNull.Value Then
                 ElseIf tool.Name = row("Toptype") Then
-                    Dim Tabstrip As New ToolStripMenuItem
-                    Tabstrip.Text = row("SysGroupText")
-                    Tabstrip.Name = row("SysGroupName")
+                    Dim child As New ToolStripMenuItem
+                    child.Text = row("SysGroupText")
+                    child.Name = row("SysGroupName")
                     If row(3) = "0" Then
-                        Tabstrip.Enabled = False
+                        child.Enabled = False
                     Else
-                        Tabstrip.Enabled = True
+                        child.Enabled = True
                     End If
                     If row(4) = "0" Then
-                        Tabstrip.Visible = True
+                        child.Visible = True
                     Else
-                        Tabstrip.Visible = False
+                        child.Visible = False
                     End If
-                    tool.DropDownItems.Add(Tabstrip)
-                    Me.toolMenuItem(Tabstrip, Tab)
+                    tool.DropDownItems.Add(child)
+                    Me.toolMenuItem(child, Tab)
                 End If
             Next
             Return tool
@@ -91,11 +91,11 @@ Partial Public Class HZHRM
 
                 If row("TopType") Is DBNull.Value Then
                 ElseIf Topnode.Name = row("Toptype") Then
-                    Dim Tabstrip As New TreeNode
-                    Tabstrip.Text = row("SysGroupText")
-                    Tabstrip.Name = row("SysGroupName")
-                    Topnode.Nodes.Add(Tabstrip)
-                    Me.toolMenuItem(Tabstrip, Tab)
+                    Dim child As New TreeNode
+                    child.Text = row("SysGroupText")
+                    child.Name = row("SysGroupName")
+                    Topnode.Nodes.Add(child)
+                    Me.toolMenuItem(child, Tab)
                 End If
             Next
             Return Topnode
