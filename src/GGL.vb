@@ -69,11 +69,7 @@ Public Module GGL
             Dim caption As String = item.ColumnName
             If hasCption.ContainsKey(caption) Then
                 Dim cap As String = hasCption.Item(caption)
-                Dim IsInvisible As Boolean = False
-                Dim invisible As String = ""
                 If cap.Split(",").Length > 1 Then
-                    IsInvisible = True
-                    invisible = cap.Split(",")(1)
                     cap = cap.Split(",")(0)
                 End If
                 item.Caption = cap
@@ -396,8 +392,7 @@ Public Module GGL
         If tree.Parent Is Nothing Then
             Return tree
         End If
-        Dim tre = tree.Parent
-        Return node(tre)
+        Return node(tree.Parent)
     End Function
     Private Function getNumber(ByVal str As String) As String
         If str.Length <= 0 Then Return 0

@@ -15,8 +15,7 @@ Partial Public Class HZHRM
                 sql += "[Id],[Coding],[Name],[Mark] " + vbCrLf
                 sql += "FROM [TabHRMOvertimeType]" + vbCrLf
                 sql += " order by CreateDate asc" + vbCrLf
-                Dim Tab As DataTable = GGL.dataset(sql).Tables(0)
-                Return Tab
+                Return GGL.dataset(sql).Tables(0)
             End Function
             Public Sub NewchangesOvertimeType(ByVal DTab As DataTable)
                 If DTab Is Nothing Then Return
@@ -60,8 +59,7 @@ Partial Public Class HZHRM
                 sql += "[Id],[Coding],[Name],[Mark] " + vbCrLf
                 sql += "FROM [TabHRMFileType]" + vbCrLf
                 sql += " order by CreateDate asc" + vbCrLf
-                Dim Tab As DataTable = GGL.dataset(sql).Tables(0)
-                Return Tab
+                Return GGL.dataset(sql).Tables(0)
             End Function
             Public Sub NewchangesFileType(ByVal DTab As DataTable)
                 If DTab Is Nothing Then Return

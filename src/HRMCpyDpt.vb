@@ -77,9 +77,7 @@ Partial Public Class HZHRM
             If tree.Parent Is Nothing Then
                 Return tree
             End If
-            Dim treeT As TreeNode = tree.Parent
-            Dim Treex As TreeNode = node(treeT)
-            Return Treex
+            Return node(tree.Parent)
         End Function
     End Class
 

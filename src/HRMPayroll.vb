@@ -34,8 +34,7 @@ Partial Public Class HZHRM
                 Sql1 += savesubjectA
                 Sql1 += "a.JobNum from TabHrmWage a where WageId='" & Replace(key, "'", "''") & "'group by a.JobNum )a " + vbCrLf
                 Sql1 += "inner join TabHRMPay b on a.jobnum =b.EmId and Dnum='" & Replace(key, "'", "''") & "'" + vbCrLf
-                Dim Taba As DataTable = dataset(Sql1).Tables(0)
-                Return Taba
+                Return dataset(Sql1).Tables(0)
             Catch ex As Exception
                 MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing
@@ -105,8 +104,7 @@ Partial Public Class HZHRM
                 Sqla += subjectstring & vbCrLf
                 Sqla += "sum(cast(Money as decimal(38,2)))as ' 'from TabHrmWage " + vbCrLf
                 Sqla += "group by WageId) b on a.DNum=b.WageId" + vbCrLf
-                Dim Tabadd As DataTable = dataset(Sqla).Tables(0)
-                Return Tabadd
+                Return dataset(Sqla).Tables(0)
             Catch ex As Exception
                 MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing

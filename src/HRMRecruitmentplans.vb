@@ -8,8 +8,7 @@ Partial Public Class HZHRM
                 Sql += "  select  distinct PlanID, max(CZdate) as CreateDate from dbo.TabHRMPlanCZ " + vbCrLf
                 Sql += "  group by PlanID ) b on a.IDII=b.PlanID  " + vbCrLf
                 Sql += " left join TabHRMPlanCZ d on a.idii=d.PlanID and d.CZdate=b.CreateDate " + vbCrLf
-                Dim Tab As DataTable = dataset(Sql).Tables(0)
-                Return Tab
+                Return dataset(Sql).Tables(0)
             Catch ex As Exception
                 MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing
@@ -42,8 +41,7 @@ Partial Public Class HZHRM
                 Sql += " group by PsnID ) c on a.CDID=c.PsnID " + vbCrLf
                 Sql += " left  JOIN TabHRMYPStatusCZ d   " + vbCrLf
                 Sql += "  on a.CDID=d.Psnid  and c.CreateDate=d.CreateDate " + vbCrLf
-                Dim Tab As DataTable = dataset(Sql).Tables(0)
-                Return Tab
+                Return dataset(Sql).Tables(0)
             Catch ex As Exception
                 MsgBox(ex.ToString, MsgBoxStyle.Information, GGL.Company)
                 Return Nothing

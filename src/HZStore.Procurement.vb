@@ -5,7 +5,6 @@ Partial Public Class HZStore
 
         '查看原材料计划数据集
         Public Function Plan(ByVal key As String) As DataSet
-            Dim ReturnValue As DataSet
             Dim sqlstr As String = ""
             key = Replace(key, "'", "''")
             sqlstr = sqlstr & "SELECT a.[id],a.[StartDate], a.[EngNum]," & vbCrLf
@@ -23,11 +22,9 @@ Partial Public Class HZStore
             sqlstr = sqlstr & " where MaterialId='" & key & "'and a.Staus<>'已取消'and a.Staus<>'已完成'" & vbCrLf
             sqlstr = sqlstr & " order by a.StartDate asc" & vbCrLf
             sqlstr = sqlstr & " compute sum(cast(a.Number as float)-isnull(b.SH_Number,0)) " & vbCrLf
-            ReturnValue = GGL.dataset(sqlstr)
-            Return ReturnValue
+            Return GGL.dataset(sqlstr)
         End Function
         Public Function WPX_KC(ByVal key As String) As DataTable
-            Dim ReturnValue As DataTable
             Dim sql As String = ""
             key = Replace(key, "'", "''")
             sql = sql & "select a.wpx_id,replace(isnull(a.wpx_name,''),' ','')+' '+replace(isnull(a.WPX_GG,''),' ','')+' '+ replace(isnull(a.WPX_YS,''),' ','') +' '+replace(isnull(a.WPX_TM,''),' ','') as fullName ," & vbCrLf
@@ -45,12 +42,10 @@ Partial Public Class HZStore
             sql = sql & "select wpx_id,CCR_Number=0,SH_Number FROM VTabCCCMXWPX a " & vbCrLf
             sql = sql & " inner join VTabCCCDJ b on a.CCC_ID=b.CCC_ID where b.SH_Staus='已审核'  )a " & vbCrLf
             sql = sql & "group by wpx_id ) b  on a.wpx_id=b.wpx_id  where a.WPX_ID='" & key & "'" & vbCrLf
-            ReturnValue = GGL.dataset(sql).Tables(0)
-            Return ReturnValue
+            Return GGL.dataset(sql).Tables(0)
         End Function
         '查看原材料采购中的数据集
         Public Function PlanEngNum(ByVal key As String) As DataSet
-            Dim ReturnValue As DataSet
             Dim sqlstr As String = ""
             key = Replace(key, "'", "''")
             sqlstr = sqlstr & "select CG_id,CGX_GetDate,wpx_id,CG_WPFullName," & vbCrLf
@@ -70,12 +65,10 @@ Partial Public Class HZStore
             sqlstr = sqlstr & "group by a.PoNum,b.WPX_ID" & vbCrLf
             sqlstr = sqlstr & ") c on b.DD_ID=c.PoNum where a.WPX_id='" & key & "'" & vbCrLf
             sqlstr = sqlstr & " and staus<>'已取消'and staus<>'任务完成'" & vbCrLf
-            ReturnValue = GGL.dataset(sqlstr)
-            Return ReturnValue
+            Return GGL.dataset(sqlstr)
         End Function
 
         Public Function SGWP(ByVal value As String) As DataTable
-            Dim ReturnValue As DataTable
             Dim sql As String = "select aa.SG_DateTime,aa.LastName,aa.SG_ID,aa.GHPsn,aa.WPX_FullName,aa.dw,aa.SGM_Number,aa.SGM_HNumber,aa.SG_GID,aa.bCG,aa.SH_title,dd.LastName as SHPsn  " & vbCrLf
             sql = sql & "   from (SELECT convert(varchar(10),b.SG_DateTime,120) as SG_DateTime,c.LastName, " & vbCrLf
             sql = sql & "  b.[SG_ID],b.GHPsn, a.WPX_FullName,a.dw,    a.SGM_Number, " & vbCrLf
@@ -84,8 +77,7 @@ Partial Public Class HZStore
             sql = sql & "  inner join VTabSGDJ b on a.SG_ID=b.SG_ID  inner join TabEmployees c on b.EM_ID=c.EmployeeID ) aa  " & vbCrLf
             sql = sql & " left join TabEmployees dd on aa.SH_Psn=dd.EmployeeID  " & vbCrLf
             sql = sql & value
-            ReturnValue = GGL.dataset(sql).Tables(0)
-            Return ReturnValue
+            Return GGL.dataset(sql).Tables(0)
         End Function
 
         Public Sub CreateSGDJTab(ByVal fDateKey As String)
@@ -232,7 +224,6 @@ Partial Public Class HZStore
         End Sub
 
         Public Function SGWPMX(ByVal VALUE As String) As DataTable
-            Dim ReturnValue As DataTable
             Dim sql As String = ""
 
 
@@ -244,12 +235,10 @@ Partial Public Class HZStore
             sql = sql & "  inner join VTabSGDJ b on a.SG_ID=b.SG_ID  inner join TabEmployees c on b.EM_ID=c.EmployeeID ) aa  " & vbCrLf
             sql = sql & " left join TabEmployees dd on aa.SH_Psn=dd.EmployeeID " & vbCrLf
             sql = sql & VALUE & vbCrLf
-            ReturnValue = GGL.dataset(sql).Tables(0)
-            Return ReturnValue
+            Return GGL.dataset(sql).Tables(0)
         End Function
 
         Public Function SGWPSP(ByVal value As String) As DataTable
-            Dim ReturnValue As DataTable
 
             Dim SQL As String
             SQL = "select a.wpx_id,replace(isnull(a.wpx_name,''),' ','')+' '+replace(isnull(a.WPX_GG,''),' ','')+' '+ replace(isnull(a.WPX_YS,''),' ','') +' '+replace(isnull(a.WPX_TM,''),' ','') as fullName ,a.dw,isnull(b.CCR_Number,'0') as CCR_Number ,isnull(b.CCC_Number,'0') as CCC_Number,isnull(b.CCCun_Number,'0') as CCCun_Number,a.* "
@@ -277,8 +266,7 @@ Partial Public Class HZStore
             SQL = SQL & " )a " & vbCrLf
             SQL = SQL & "  group by wpx_id ) b  on a.wpx_id=b.wpx_id " & vbCrLf
             SQL = SQL & value
-            ReturnValue = GGL.dataset(SQL).Tables(0)
-            Return ReturnValue
+            Return GGL.dataset(SQL).Tables(0)
         End Function
 
         Public Sub loadView(ByVal ListView As ListView, ByVal SQL As String) '加载原材料数量视图
@@ -340,7 +328,6 @@ Partial Public Class HZStore
         End Sub
 
         Public Function Statistics(ByVal KEY As String) As DataSet
-            Dim ReturnValue As DataSet
             Dim sqlstr As String = ""
             KEY = Replace(KEY, "'", "''")
             sqlstr = sqlstr & "select " & vbCrLf
@@ -388,8 +375,7 @@ Partial Public Class HZStore
             sqlstr = sqlstr & " inner join VTabCCCDJ b on a.CCC_ID=b.CCC_ID where b.SH_Staus='已审核'  )a " & vbCrLf
             sqlstr = sqlstr & "group by wpx_id ) b  on a.wpx_id=b.wpx_id  where a.WPX_ID='" & KEY & "'" & vbCrLf
 
-            ReturnValue = GGL.dataset(sqlstr)
-            Return ReturnValue
+            Return GGL.dataset(sqlstr)
         End Function
 
     End Class

@@ -245,8 +245,7 @@ Partial Public Class HZStore
             sql &= "left join TabEmployees Em on b.psn_id2=Em.EmployeeID " & vbCrLf
             sql &= value & vbCrLf
             sql &= "order by b.LL_Date  " & vbCrLf
-            Dim DtalSJ As DataTable = dataset(sql).Tables(0)
-            Return DtalSJ
+            Return dataset(sql).Tables(0)
         End Function
 
         Function CCCDJEdit(ByVal value As String) As DataTable
@@ -264,8 +263,7 @@ Partial Public Class HZStore
             sql &= " inner join TabDepatement n on b.DP_ID=n.DP_ID" & vbCrLf
             sql &= value & vbCrLf
             sql &= "  order by b.CCC_ID " & vbCrLf
-            Dim DtalDJs As DataTable = dataset(sql).Tables(0)
-            Return DtalDJs
+            Return dataset(sql).Tables(0)
         End Function
 
         Function CCCDTab(ByVal Key As String) As DataTable
@@ -287,8 +285,7 @@ Partial Public Class HZStore
             sql &= " where SG_GID=@Key and SH_title='已审核') " & vbCrLf
             sql &= " group by a.wpx_id,b.wpx_name ,b.WPX_TM,b.WPX_GG ,a.SGM_HPrice,b.dw,b.WPX_YS, c.CCCun_Number " & vbCrLf
             sql &= ""
-            Dim DtalDJs As DataTable = dataset(sql, New SqlParameter("@Key", Key & "")).Tables(0)
-            Return DtalDJs
+            Return dataset(sql, New SqlParameter("@Key", Key & "")).Tables(0)
         End Function
 
     End Class

@@ -80,8 +80,7 @@ Partial Public Class HZStore
             sql = sql & "left join dbo.TabAuthors au on b.Psn_ID=au.QY_ID" & vbCrLf
             sql = sql & " where  b.PoNum='" & Replace(DD_ID, "'", "''") & "' and a.WPX_ID='" & Replace(WPX_ID, "'", "''") & "' " & vbCrLf
             sql = sql & " order by b.CCR_date asc "
-            Dim dtDD As DataTable = GGL.dataset(sql).Tables(0)
-            Return dtDD
+            Return GGL.dataset(sql).Tables(0)
         End Function
         Public Sub CreateCGDJTab(ByVal fDateKey As String)
             Dim CGDJtabmc, CGDJtabName, CGDJsj As String
@@ -223,8 +222,7 @@ Partial Public Class HZStore
             sql = sql & "  b.dw,cast(sum(a.SGM_HNumber) as varchar) as HNumber ,a.SGM_HPrice,sum(a.SGM_HNumber) * a.SGM_HPrice as AllMoney from VTabSGM a inner join  TabWP b on a.wpx_id=b.wpx_id "
             sql = sql & " inner join VTabSGDJ c on a.SG_ID=c.SG_ID where c.SG_ID='" & Replace(key, "'", "''") & "' "
             sql = sql & " group by c.SG_GID,b.dw,b.wpx_name ,b.WPX_TM,b.WPX_GG,b.WPX_YS,a.SGM_HPrice,b.wpx_id "
-            Dim dt As DataTable = GGL.dataset(sql).Tables(0)
-            Return dt
+            Return GGL.dataset(sql).Tables(0)
         End Function
         Public Function CKCKWP(ByVal VALUE As String) As DataTable
             Dim sql As String = "select a.wpx_id,replace(isnull(a.wpx_name,''),' ','')+' '+replace(isnull(a.WPX_GG,''),' ','')+' '+ replace(isnull(a.WPX_YS,''),' ','') +' '+replace(isnull(a.WPX_TM,''),' ','') as fullName ,a.dw,isnull(b.CCR_Number,'0') as CCR_Number ,isnull(b.CCC_Number,'0') as CCC_Number,isnull(b.CCCun_Number,'0') as CCCun_Number,a.* "
@@ -250,8 +248,7 @@ Partial Public Class HZStore
             sql = sql & " )a " & vbCrLf
             sql = sql & "  group by wpx_id ) b  on a.wpx_id=b.wpx_id " & vbCrLf
             sql = sql & VALUE
-            Dim dt As DataTable = GGL.dataset(sql).Tables(0)
-            Return dt
+            Return GGL.dataset(sql).Tables(0)
         End Function
         Public Function CKRKWP(ByVal value As String) As DataTable
             Dim sql As String = "select a.wpx_id,replace(isnull(a.wpx_name,''),' ','')+' '+replace(isnull(a.WPX_GG,''),' ','')+' '+ replace(isnull(a.WPX_YS,''),' ','') +' '+replace(isnull(a.WPX_TM,''),' ','') as fullName ,a.dw,isnull(b.CCR_Number,'0') as CCR_Number ,isnull(b.CCC_Number,'0') as CCC_Number,isnull(b.CCCun_Number,'0') as CCCun_Number,a.* "
@@ -277,8 +274,7 @@ Partial Public Class HZStore
             sql = sql & " )a " & vbCrLf
             sql = sql & "  group by wpx_id ) b  on a.wpx_id=b.wpx_id " & vbCrLf
             sql = sql & value
-            Dim dt As DataTable = GGL.dataset(sql).Tables(0)
-            Return dt
+            Return GGL.dataset(sql).Tables(0)
         End Function
         Public Function loadByDateWp(ByVal value As String, ByVal startdate As String, ByVal EndDate As String) As DataTable
             Dim sql As String = ""
@@ -286,8 +282,7 @@ Partial Public Class HZStore
             sql = sql & " ,isnull([price],'0.00') as price ,isnull([CGX_Price],'0.00') as CGX_Price from [VTabCGMXWP] "
             sql = sql & " where (CGX_GetDate is null or CGX_GetDate='' or CGX_GetDate between '" & Replace(startdate, "'", "''") & "' and '" & Replace(EndDate, "'", "''") & "')"
             sql = sql & value
-            Dim dt As DataTable = GGL.dataset(sql).Tables(0)
-            Return dt
+            Return GGL.dataset(sql).Tables(0)
         End Function
     End Class
 End Class

@@ -211,8 +211,7 @@ Partial Public Class HZStore
             Sql += "left join TabEmployees Em on b.psn_id2=Em.EmployeeID " + vbCrLf
             Sql += " where b.GC_ID='" + Replace(Key, "'", "''") + "'" + vbCrLf
             Sql += "order by b.LL_Date  " + vbCrLf
-            Dim dt As DataTable = dataset(Sql).Tables(0)
-            Return dt
+            Return dataset(Sql).Tables(0)
         End Function
 
         Public Function CCCRRR() As DataTable
@@ -228,8 +227,7 @@ Partial Public Class HZStore
             mysql += " on a.wpx_id =b.wpx_id and c.GC_ID=b.GC_ID " + vbCrLf
             mysql += " group by a.wpx_id ,a.WPX_ALLName,b.CCC_Number,c.GC_ID  " + vbCrLf
 
-            Dim dt As DataTable = dataset(mysql).Tables(0)
-            Return dt
+            Return dataset(mysql).Tables(0)
 
         End Function
 
@@ -307,9 +305,8 @@ Partial Public Class HZStore
             StrSql += " from VTabSGM a inner join  TabWP b on a.wpx_id=b.wpx_id where  a.SG_ID in " + vbCrLf
             StrSql += " (select distinct SG_ID from VTabSGDJ where SG_GID='" + Replace(key, "'", "''") + "' and SH_title='已审核' and bcg<>'0') " + vbCrLf
             StrSql += "  group by a.wpx_id,b.wpx_name ,b.WPX_TM,b.WPX_GG ,a.SGM_HPrice,b.dw,b.WPX_YS" + vbCrLf
-            Dim dt As DataTable = dataset(StrSql).Tables(0)
+            Return dataset(StrSql).Tables(0)
 
-            Return dt
 
         End Function
 

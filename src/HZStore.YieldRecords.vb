@@ -204,8 +204,7 @@ Partial Public Class HZStore
             sql &= "where Production='丝印' "
             sql &= "  and StartDate <='" & SqlText(EndDateMonths) & "'"
             sql &= "and a.KLNum<>'' ) b on a.EngNum=b.EngNum " & vbNewLine
-            Dim DT As DataTable = GGL.dataset(sql).Tables(0)
-            Return DT
+            Return GGL.dataset(sql).Tables(0)
         End Function
 
         Public Sub SaveScreenSum(ByVal u As UltraGrid, ByVal DateMonths As DateTimePicker, ByVal UserLog As String)

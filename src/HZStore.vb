@@ -58,9 +58,7 @@ Partial Public Class HZStore
             str += " FROM [TabHRMCode] a  left join (select * from TabHRMTwo where GroupOneID='" & SqlText(userlog) & "')  " & vbCrLf
             str += "  b on a.SysGroupName =b.Code  " & vbCrLf
             str += " order by a.sort asc " & vbCrLf
-            Dim dt As DataTable
-            dt = GGL.dataset(str).Tables(0)
-            LoginTab = dt
+            LoginTab = GGL.dataset(str).Tables(0)
         End Sub
 #End Region
 
@@ -158,9 +156,6 @@ Partial Public Class HZStore
                     Dim Tool As New TreeNode
                     Tool.Name = row("SysGroupName")
                     Tool.Text = row("SysGroupText")
-                    Dim Tooln As New TreeNode
-                    Tooln.Name = row("SysGroupName")
-                    Tooln.Text = row("Toptype") '加入ImageKey的话在Toptype字段存相应图标名称即可
                     toolMenuItem(Tool, Data)
                     If Not Tool Is Nothing Then
                         TreeView.Nodes.Add(Tool)

@@ -10,8 +10,7 @@ Partial Public Class HZHRM
             sql += " FROM [TabHRMCode] a  left join (select * from TabHRMTwo where GroupOneID='" & Replace(userlog, "'", "''") & "')  " + vbCrLf
             sql += "  b on a.SysGroupName =b.Code  " + vbCrLf
             sql += " order by a.sort asc " + vbCrLf
-            Dim Tablogin As DataTable = dataset(sql).Tables(0)
-            LoginTab = Tablogin
+            LoginTab = dataset(sql).Tables(0)
         End Sub
 
         Public Sub loadMen(ByVal UserLog As String, ByVal Menu As MenuStrip)
@@ -74,10 +73,6 @@ Partial Public Class HZHRM
                     Dim tool As New TreeNode
                     tool.Name = row("SysGroupName")
                     tool.Text = row("SysGroupText")
-
-                    Dim nodeA As New TreeNode
-                    nodeA.Name = row("SysGroupName")
-                    nodeA.Text = row("Toptype")
                     toolMenuItem(tool, Tablogin)
                     If tool IsNot Nothing Then
                         TreeView.Nodes.Add(tool)
