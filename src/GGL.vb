@@ -364,7 +364,7 @@ Public Module GGL
                 result = SaveYear & "-" & SaveMonth & "-" & SaveDay
             End If
         End If
-        Return result.ToString
+        Return result
     End Function
     Public Sub EMKeyPressText(ByVal p As Windows.Forms.Control)
         Try
@@ -488,7 +488,7 @@ Public Module GGL
             End If
             If rtvalue.Length < 8 Then
                 For i As Integer = 1 To 8 - rtvalue.Length
-                    rtvalue = "0" & rtvalue.ToString
+                    rtvalue = "0" & rtvalue
                 Next i
             End If
             result = key.Trim & rtvalue
@@ -516,10 +516,10 @@ Public Module GGL
             End If
             If rtvalue.Length < 6 Then
                 For i As Integer = 1 To 6 - rtvalue.Length
-                    rtvalue = "0" & rtvalue.ToString
+                    rtvalue = "0" & rtvalue
                 Next
             End If
-            CKDH &= rtvalue.ToString
+            CKDH &= rtvalue
 
 
             Return CKDH
@@ -545,10 +545,10 @@ Public Module GGL
             End If
             If rtvalue.Length < 6 Then
                 For i As Integer = 1 To 6 - rtvalue.Length
-                    rtvalue = "0" & rtvalue.ToString
+                    rtvalue = "0" & rtvalue
                 Next
             End If
-            CKDH &= rtvalue.ToString
+            CKDH &= rtvalue
 
 
             Return CKDH

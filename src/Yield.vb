@@ -7,7 +7,7 @@ Partial Public Class HZStore
 
 
                 u.DataBind()
-                Dim Tab As DataTable = CType(u.DataSource, DataTable)
+                Dim Tab As DataTable = u.DataSource
                 If Tab Is Nothing Then Exit Sub
                 ' GetChanges returns Nothing when no rows were added, modified or deleted. Exiting
                 ' here avoids sending an empty batch.
@@ -198,7 +198,7 @@ Partial Public Class HZStore
         Sub SaveQ(ByVal listbox As ListBox, ByVal u As Infragistics.Win.UltraWinGrid.UltraGrid, ByVal TabName As String)
             Try
                 If listbox.SelectedItems.Count > 0 Then
-                    Dim Tab As DataTable = CType(u.DataSource, DataTable)
+                    Dim Tab As DataTable = u.DataSource
                     If Tab.GetChanges IsNot Nothing AndAlso Tab.Rows.Count > 0 Then
                         ' Spaces are removed and quotes are doubled once here. SysGroup is then
                         ' placed into the SQL with no further escaping.
