@@ -336,7 +336,7 @@ Public Class Engine
         Next
         For Each kv As KeyValuePair(Of String, TypeSp) In o.LenCols
             Dim q As String = TSql.QI(kv.Key)
-            tooLong.Add("tsql('len', NEW." & q & ", " & TSql.Q(kv.Value.Name) & ") > " & kv.Value.P)
+            tooLong.Add(LenExpr("NEW." & q, kv.Value.Name) & " > " & kv.Value.P)
             cols.Add(q)
         Next
         cond.AddRange(tooLong)
@@ -353,6 +353,18 @@ Public Class Engine
 
     Private Shared Function BitExpr(ByVal q As String) As String
         Return "(CASE WHEN " & q & " IS NULL THEN NULL WHEN lower(" & q & ") IN ('true','false') THEN (lower(" & q & ") = 'true') WHEN CAST(" & q & " AS REAL) <> 0 THEN 1 ELSE 0 END)"
+    End Function
+
+    ' Text length in SQLite's own functions, so that other SQLite clients can still write the file: characters for n-types,
+    ' else bytes in the Chinese code page (two a character past ASCII): UTF-8 bytes less each three-byte character's lead byte.
+    Private Shared Function LenExpr(ByVal q As String, ByVal typeName As String) As String
+        Dim s As String = "rtrim(" & q & ", ' ')"
+        If typeName.StartsWith("n") Then Return "length(" & s & ")"
+        s = "CAST(" & s & " AS BLOB)"
+        For b As Integer = &HE0 To &HEF
+            s = "replace(" & s & ", X'" & b.ToString("X2") & "', '')"
+        Next
+        Return "length(CAST(" & s & " AS BLOB))"
     End Function
 
     ' DROP TABLE, of a table the batch made (SELECT ... INTO #t).

@@ -299,10 +299,6 @@ Public Class TsqlFunction
                     Return TVal.StrCast(a(1), CInt(a(2)), CInt(a(3)), CInt(a(4)))
                 Case "dt"
                     Return TVal.DtCast(a(1), a.Length > 2 AndAlso CInt(a(2)) = 1)
-                Case "len"   ' bytes in the Chinese code page (two a character past ASCII), characters for n-types; trailing spaces aside
-                    If TVal.IsNul(a(1)) Then Return 0L
-                    Dim s As String = TVal.ToStr(a(1)).TrimEnd(" "c)
-                    Return If(CStr(a(2)).StartsWith("n"), CLng(s.Length), CLng(s.Sum(Function(c) If(AscW(c) > 127, 2, 1))))
                 Case "newid"
                     Return Guid.NewGuid().ToString().ToUpperInvariant()
                 Case "numeq"   ' a number and a text that reads as the same number
